@@ -10,6 +10,7 @@ Public Class WLineWork
     ''' </summary>
     Dim LineIntSec() As Hairetsu.Point
     Dim LineIntSec2() As Hairetsu.Point
+    Dim Val As Double
 
     ''' <summary>
     ''' Orders points by distance from (X0, Y0), nearest first, with an O(n²) selection sort. The
@@ -456,6 +457,7 @@ Skip1:
         If Hairetsu.stAxis(i).ItWall Is Nothing Then
             MessageBox.Show("壁厚が0か構成要素がありません。壁の作成を中止します。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Application.Exit()
+            Exit Sub
         End If
         ' Only pieces no longer than 1500 can become openings.
         Dim SkipLength As Single = 1500
