@@ -57,8 +57,15 @@ Public Module Program
         If Hairetsu.stAxis(0).ItWall Is Nothing Then Exit Sub
         NewWLineWork.LineMaxVector()
         NewWLineWork.HoulakuInteglate()
+        Call New SitsuWork().SitsuMake()
 
         NewTextWork.TextOut()
+        ' Form13 lets the user leave rooms out of the total before TextOut2 writes it.
+        If NewTextWork.TotalFlg = 1 AndAlso UBound(Hairetsu.stSitsu) > -1 Then
+            Using NewForm13 As New Form13
+                NewForm13.ShowDialog()
+            End Using
+        End If
         NewTextWork.TextOut2()
     End Sub
 

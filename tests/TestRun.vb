@@ -42,7 +42,7 @@ Public Class TestRun
     End Function
 
     Private Sub Tick_Tick(sender As Object, e As EventArgs) Handles Tick.Tick
-        For Each f As Form In Application.OpenForms
+        For Each f As Form In Application.OpenForms.Cast(Of Form).Reverse()
             If f.Modal Then
                 Captions.Add(f.Text)
                 f.DialogResult = Answer
