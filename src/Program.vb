@@ -56,8 +56,18 @@ Public Module Program
         NewWLineWork.WallMake1D()
         If Hairetsu.stAxis(0).ItWall Is Nothing Then Exit Sub
         NewWLineWork.LineMaxVector()
+        ' KaikoMake searches the centre lines by LineMaxVector's groups X, Y, W and the rest.
+        Hairetsu.XAxisSeg = (From e In Hairetsu.EachLine Where e.Cood = 0 Select e.ItWall).ToArray
+        Hairetsu.YAxisSeg = (From e In Hairetsu.EachLine Where e.Cood = 1 Select e.ItWall).ToArray
+        Hairetsu.WAxisSeg = (From e In Hairetsu.EachLine Where e.Cood = 2 Select e.ItWall).ToArray
+        Hairetsu.NAxisSeg = (From e In Hairetsu.EachLine Where e.Cood > 2 Select e.ItWall).ToArray
         NewWLineWork.HoulakuInteglate()
         Call New SitsuWork().SitsuMake()
+
+        ' Windows come before KaikoMake, which cuts every door and window out of the wall lines.
+        Dim NewKaikoWork As New KaikoWork
+        If Hairetsu.MadoFlag Then NewKaikoWork.GaisyuMake()
+        NewKaikoWork.KaikoMake()
 
         NewTextWork.TextOut()
         ' Form13 lets the user leave rooms out of the total before TextOut2 writes it.

@@ -35,6 +35,10 @@ Public Class TestRun
         Next
         File.WriteAllLines(Path.Combine(Dir, "WallMakeSetting.txt"), Setting)
         File.WriteAllText(Path.Combine(Dir, "jwc_temp.txt"), Content)
+        ' Each run starts from the state of a new process.
+        For Each f In GetType(Hairetsu).GetFields()
+            If f.Name <> "MyCal" Then f.SetValue(Nothing, If(f.FieldType.IsValueType, Activator.CreateInstance(f.FieldType), Nothing))
+        Next
         Program.WallMake(Path.Combine(Dir, "jwc_temp.txt"), Path.Combine(Dir, "WallMakeSetting.txt"))
         ' Takes the quit that WallMake1D's Application.Exit posts, which would end the next dialog.
         Application.DoEvents()
