@@ -1257,8 +1257,8 @@ lastLine:
                     End If
 
                 Else
-                    ' A span no longer than one pitch gets only the two end lines, and the method
-                    ' returns here.
+                    ' A span no longer than one pitch gets only the two end lines, and the pitch
+                    ' steps below are skipped.
                     daisu = 1
                     DsPst = LnDist / 2
                     ReDim WLn(daisu)
@@ -1272,7 +1272,7 @@ lastLine:
                     WLn(1).EnPoint.ptX = RXEn
                     WLn(1).EnPoint.ptY = RYEn
 
-                    Exit Sub
+                    GoTo StoreAxis
 
                 End If
                 ' The base line is rebuilt around the midpoint of the first axis line. TmpArray
@@ -1359,6 +1359,8 @@ lastLine:
                     ' axis line when the division was exact or split.
                     If i = 1 Or i = daisu Then
                         LnDst += KjnSpan + DsPst
+                        ' A single bay is both the first and the last, so it carries DsPst twice.
+                        If i = 1 And i = daisu Then LnDst += DsPst
 
                     Else
                         LnDst += KjnSpan
@@ -1400,7 +1402,7 @@ lastLine:
                 WLn(0).EnPoint.ptY = Yen
 
             End If
-
+StoreAxis:
             If Axis = "X" Then
 
                 XClmnAxis = WLn
@@ -1569,7 +1571,7 @@ lastLine:
                         VClmnAxis(j).EnPoint.ptY = VClmnAxis(j).EnPoint.ptY + tmpY
                     Next
                 End If
-            Else
+            ElseIf PreDataIn = 0 Then
                 ' Without a match, nothing is recomputed and the outline edges are not rebuilt.
                 MessageBox.Show("前回値を適用できません。" + vbNewLine + "最初から入力して下さい。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub

@@ -68,6 +68,13 @@ Public Module Program
         Dim NewKaikoWork As New KaikoWork
         If Hairetsu.MadoFlag Then NewKaikoWork.GaisyuMake()
         NewKaikoWork.KaikoMake()
+        ' ClmnDataIn keeps the saved wall axes in the instance, so both steps use one ColumnWork.
+        If Hairetsu.HashiraFlag Then
+            Dim NewColumnWork As New ColumnWork
+            NewColumnWork.ClmnAxisMake()
+            NewColumnWork.ClmnMake()
+        End If
+        If Hairetsu.SunpoFlag Then Call New SunpoWork().SunpoMake()
 
         NewTextWork.TextOut()
         ' Form13 lets the user leave rooms out of the total before TextOut2 writes it.

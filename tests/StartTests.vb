@@ -6,21 +6,21 @@ Public Class StartTests
     <Fact>
     Public Sub WorkMode2JoinsFacesAtCorners()
         Using t As New TestRun
-            Dim Out = t.Run(TestRun.Header & TestRun.Rectangle, "WorkMode=2", "MadoFlag=False", "KaikoFlag=False")
+            Dim Out = t.Run(TestRun.Header & TestRun.Rectangle, "WorkMode=2")
             Assert.Equal(New String() {"lg0", "ly0",
                 "75 75 5925 75", "-75 -75 6075 -75", "5925 75 5925 3925", "6075 -75 6075 4075",
                 "5925 3925 75 3925", "6075 4075 -75 4075", "75 3925 75 75", "-75 4075 -75 -75", "#"},
-                Out.Skip(Array.IndexOf(Out, "cn0") + 1).Where(Function(s) Not s.StartsWith("ch ")))
+                Out.Skip(Array.IndexOf(Out, "cn0") + 1))
         End Using
     End Sub
 
     <Fact>
     Public Sub WorkMode1WritesPlainPairs()
         Using t As New TestRun
-            Dim Out = t.Run(TestRun.Header & TestRun.Rectangle, "WorkMode=1", "MadoFlag=False", "KaikoFlag=False")
+            Dim Out = t.Run(TestRun.Header & TestRun.Rectangle, "WorkMode=1")
             Assert.Equal(New String() {"0 75 6000 75", "0 -75 6000 -75", "5925 0 5925 4000", "6075 0 6075 4000",
                 "6000 3925 0 3925", "6000 4075 0 4075", "75 4000 75 0", "-75 4000 -75 0", "#"},
-                Out.Skip(Array.IndexOf(Out, "ly0", 5) + 1).Where(Function(s) Not s.StartsWith("ch ")))
+                Out.Skip(Array.IndexOf(Out, "ly0", 5) + 1))
         End Using
     End Sub
 

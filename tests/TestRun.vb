@@ -14,6 +14,10 @@ Public Class TestRun
     ''' <summary>The four centre lines of a 6000 x 4000 plan.</summary>
     Public Const Rectangle As String = " 0 0 6000 0" & vbLf & " 6000 0 6000 4000" & vbLf & " 6000 4000 0 4000" & vbLf & " 0 4000 0 0" & vbLf
 
+    ''' <summary>Every job is off first, so that each test turns on the ones it checks.</summary>
+    Private Shared ReadOnly JobsOff As String() = {"ReplaceSquareFlag=False", "YukouFlag=False", "ReplaceSitsuNameFlag=False",
+        "KaikoFlag=False", "MadoFlag=False", "HashiraFlag=False", "SunpoFlag=False"}
+
     Public ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
     ''' <summary>What every modal window shown is closed with, and the captions seen.</summary>
     Public Answer As DialogResult = DialogResult.OK
@@ -29,7 +33,7 @@ Public Class TestRun
     ''' <summary>Writes Content as jwc_temp.txt, runs the start and returns the file it leaves.</summary>
     Public Function Run(Content As String, ParamArray Changes() As String) As String()
         Dim Setting = File.ReadAllLines(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "WallMakeSetting.txt")).ToList
-        For Each c In Changes
+        For Each c In JobsOff.Concat(Changes)
             Setting.RemoveAll(Function(s) s.StartsWith(c.Split("="c)(0) & "="))
             Setting.Add(c)
         Next
