@@ -1075,6 +1075,7 @@ Public Class TextWork
                             y2 = stWalls(i).ItWallR.EnPoint.ptY
                             NewForm1.DnLine(x1, y1, x2, y2, iScale, i + Num3 + 1)
                         Next
+                        NewForm1.OldNumAdd(num6 * 2 + 2)
 
                     End If
                 ElseIf WorkMode = 2 Then

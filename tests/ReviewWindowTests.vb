@@ -59,4 +59,21 @@ Public Class ReviewWindowTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Through the start with Intercept: the walls come only from the window, after the door, and
+    ''' the door jambs sent after the WorkMode 1 walls do not take their places.
+    ''' </summary>
+    <Fact>
+    Public Sub InterceptTakesWallsFromTheWindow()
+        Using t As New TestRun
+            Dim Out = t.Run(TestRun.Header & TestRun.Rectangle & " 1500 -500 1500 500" & vbLf,
+                            "AdptFlag=True", "Intercept=True", "WorkMode=1", "KaikoFlag=True")
+            Assert.Equal(New String() {"確認"}, t.Captions)
+            Assert.Equal(New String() {"1900 75 1900 -75", "1100 75 1100 -75", "lg0", "ly1", "lc2", "1900 0 1100 0",
+                "0 75 6000 75", "5925 0 5925 4000", "6000 3925 0 3925", "75 4000 75 0",
+                "0 -75 6000 -75", "6075 0 6075 4000", "6000 4075 0 4075", "-75 4000 -75 0",
+                "1900 75 1900 -75", "1100 75 1100 -75", "#"}, Out.Skip(Array.IndexOf(Out, "cn0") + 1))
+        End Using
+    End Sub
+
 End Class
