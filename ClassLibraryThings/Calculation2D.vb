@@ -56,12 +56,6 @@ Public Class Calculation2D
     ''' </summary>
     Public Shared BoundY2() As Double
 
-    ''' <summary>
-    ''' Creates the calculator with an all-zero current line.
-    ''' </summary>
-    Public Sub New()
-    End Sub
-
     ' ---------- small shared helpers ----------
 
     Private Shared Function Cross(ByVal ax As Double, ByVal ay As Double, ByVal bx As Double, ByVal by As Double) As Double
