@@ -425,10 +425,10 @@ Public Class Calculation2D
     ''' (within 0.001) or when the arrays are Nothing.
     ''' </summary>
     Public Function JdgPntInPoly2(ByVal x As Double, ByVal y As Double) As Boolean
-        If BoundX1 Is Nothing OrElse BoundY1 Is Nothing OrElse BoundX2 Is Nothing OrElse BoundY2 Is Nothing Then Return False
-        Dim n = Math.Min(Math.Min(BoundX1.Length, BoundY1.Length), Math.Min(BoundX2.Length, BoundY2.Length))
+        ' LineBoundary sizes the four arrays together.
+        If BoundX1 Is Nothing Then Return False
         Dim inside = False
-        For i = 0 To n - 1
+        For i = 0 To UBound(BoundX1)
             Dim x1 = BoundX1(i), y1 = BoundY1(i), x2 = BoundX2(i), y2 = BoundY2(i)
             If OnSegment(x, y, x1, y1, x2, y2, EPS_LEN) Then Return False
             If (y1 > y) <> (y2 > y) AndAlso x < x1 + (y - y1) * (x2 - x1) / (y2 - y1) Then inside = Not inside

@@ -95,10 +95,7 @@ Public Class SitsuWork
                 Dim p = outer.Pts(i), q = outer.Pts(first)
                 If p.ptX < q.ptX OrElse (p.ptX = q.ptX AndAlso p.ptY < q.ptY) Then first = i
             Next
-            Dim deg(NdX.Count - 1) As Integer
-            For e = 0 To EdA.Count - 1
-                deg(EdA(e)) += 1 : deg(EdB(e)) += 1
-            Next
+            Dim deg = Degrees()
             ' The outer face runs clockwise; walk it backwards from the first vertex. A point where
             ' a wall meets the outline is kept; a mere joint inside a straight run is not.
             Dim poly As New List(Of Hairetsu.Point)
@@ -179,10 +176,7 @@ Public Class SitsuWork
         Dim changed As Boolean = True
         Do While changed
             changed = False
-            Dim deg(NdX.Count - 1) As Integer
-            For e = 0 To EdA.Count - 1
-                deg(EdA(e)) += 1 : deg(EdB(e)) += 1
-            Next
+            Dim deg = Degrees()
             For e = EdA.Count - 1 To 0 Step -1
                 If deg(EdA(e)) < 2 OrElse deg(EdB(e)) < 2 Then
                     EdA.RemoveAt(e) : EdB.RemoveAt(e) : EdW.RemoveAt(e)
@@ -191,6 +185,15 @@ Public Class SitsuWork
             Next
         Loop
     End Sub
+
+    ''' <summary>The number of edges at each point.</summary>
+    Private Function Degrees() As Integer()
+        Dim deg(NdX.Count - 1) As Integer
+        For e = 0 To EdA.Count - 1
+            deg(EdA(e)) += 1 : deg(EdB(e)) += 1
+        Next
+        Return deg
+    End Function
 
     ''' <summary>Walks every half-edge once, turning at each point to the next edge clockwise from
     ''' the one it came along, so each face lies on the left of its walk.</summary>
