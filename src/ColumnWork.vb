@@ -2709,8 +2709,8 @@ StoreAxis:
             t(4) = Right(tString, ColNum - LastSC(i - 1))
 
 
-            ' A row whose start point or end point is (0, 0) is skipped.
-            If Val(t(1)) = 0 And Val(t(2)) = 0 Or Val(t(3)) = 0 And Val(t(4)) = 0 Then
+            ' A row of four zeros, an unused entry ClmnDataOut writes as " 0 0 0 0", is skipped.
+            If Val(t(1)) = 0 And Val(t(2)) = 0 And Val(t(3)) = 0 And Val(t(4)) = 0 Then
 
             Else
                 XClmnAxis(sj).StPoint.ptX = Val(t(1))
@@ -2762,7 +2762,7 @@ StoreAxis:
             t(4) = Right(tString, ColNum - LastSC(i - 1))
 
 
-            If Val(t(1)) = 0 And Val(t(2)) = 0 Or Val(t(2)) = 0 And Val(t(3)) = 0 Then
+            If Val(t(1)) = 0 And Val(t(2)) = 0 And Val(t(3)) = 0 And Val(t(4)) = 0 Then
 
             Else
                 YClmnAxis(sj).StPoint.ptX = Val(t(1))
@@ -2825,7 +2825,7 @@ StoreAxis:
                     t(4) = Right(tString, ColNum - LastSC(i - 1))
 
 
-                    If Val(t(1)) = 0 And Val(t(2)) = 0 Or Val(t(2)) = 0 And Val(t(3)) = 0 Then
+                    If Val(t(1)) = 0 And Val(t(2)) = 0 And Val(t(3)) = 0 And Val(t(4)) = 0 Then
 
                     Else
                         WClmnAxis(sj).StPoint.ptX = Val(t(1))
@@ -2877,7 +2877,7 @@ StoreAxis:
                     t(4) = Right(tString, ColNum - LastSC(i - 1))
 
 
-                    If Val(t(1)) = 0 And Val(t(2)) = 0 Or Val(t(2)) = 0 And Val(t(3)) = 0 Then
+                    If Val(t(1)) = 0 And Val(t(2)) = 0 And Val(t(3)) = 0 And Val(t(4)) = 0 Then
 
                     Else
                         VClmnAxis(sj).StPoint.ptX = Val(t(1))
@@ -2932,8 +2932,8 @@ StoreAxis:
                 t(4) = Right(tString, ColNum - LastSC(i - 1))
 
 
-                ' A row whose start point or end point is (0, 0) is skipped.
-                If Val(t(1)) = 0 And Val(t(2)) = 0 Or Val(t(3)) = 0 And Val(t(4)) = 0 Then
+                ' A row of four zeros, an unused entry ClmnDataOut writes as " 0 0 0 0", is skipped.
+                If Val(t(1)) = 0 And Val(t(2)) = 0 And Val(t(3)) = 0 And Val(t(4)) = 0 Then
 
                 Else
                     XAxisPre(sj).StPoint.ptX = Val(t(1))
@@ -2984,7 +2984,7 @@ StoreAxis:
                 t(4) = Right(tString, ColNum - LastSC(i - 1))
 
 
-                If Val(t(1)) = 0 And Val(t(2)) = 0 Or Val(t(2)) = 0 And Val(t(3)) = 0 Then
+                If Val(t(1)) = 0 And Val(t(2)) = 0 And Val(t(3)) = 0 And Val(t(4)) = 0 Then
 
                 Else
                     YAxisPre(sj).StPoint.ptX = Val(t(1))

@@ -33,9 +33,9 @@ Public Class ColumnDimensionTests
     <Fact>
     Public Sub SavedLayoutFollowsTheMovedPlan()
         Using t As New TestRun
-            Dim Fresh = Centres(t.Run(TwoBays(10000, 10000), "HashiraFlag=True", "ClmSpanX=2000", "ClmSpanY=3000"))
+            Dim Fresh = Centres(t.Run(TwoBays(0, 0), "HashiraFlag=True", "ClmSpanX=2000", "ClmSpanY=3000"))
             Assert.Equal(8, Fresh.Length)
-            Dim Moved = Centres(t.Run(TwoBays(11000, 10500), "HashiraFlag=True", "ClmSpanX=3000", "ClmSpanY=4000", "PreClmDataFlg=True"))
+            Dim Moved = Centres(t.Run(TwoBays(1000, 500), "HashiraFlag=True", "ClmSpanX=3000", "ClmSpanY=4000", "PreClmDataFlg=True"))
             Assert.Equal(Fresh.Select(Function(s) (CDbl(s.Split(" "c)(0)) + 1000) & " " & (CDbl(s.Split(" "c)(1)) + 500)), Moved)
         End Using
     End Sub
