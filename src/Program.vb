@@ -63,6 +63,8 @@ Public Module Program
         Hairetsu.NAxisSeg = (From e In Hairetsu.EachLine Where e.Cood > 2 Select e.ItWall).ToArray
         NewWLineWork.HoulakuInteglate()
         Call New SitsuWork().SitsuMake()
+        ' Columns and dimension chains run along the outline, which no room closed here.
+        If Hairetsu.stWholeSum.PolyLine Is Nothing Then Hairetsu.HashiraFlag = False : Hairetsu.SunpoFlag = False
 
         ' Windows come before KaikoMake, which cuts every door and window out of the wall lines.
         Dim NewKaikoWork As New KaikoWork

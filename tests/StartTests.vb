@@ -25,6 +25,16 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub OpenPlanWithColumnsAndChainsGivesItsFaces()
+        Using t As New TestRun
+            Dim Out = t.Run(TestRun.Header & " 1000 5000 1000 1000" & vbLf & " 1000 1000 7000 1000" & vbLf & " 7000 1000 7000 5000" & vbLf,
+                            "HashiraFlag=True", "SunpoFlag=True")
+            Assert.Equal(New String() {"1075 1075 1075 5000", "925 5000 925 925", "925 5000 1075 5000", "1075 1075 6925 1075",
+                "925 925 7075 925", "6925 1075 6925 5000", "7075 925 7075 5000", "7075 5000 6925 5000"}, Out.Skip(9).Take(8))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub NoWallLeavesFileAsItWas()
         Using t As New TestRun
             Dim Content = TestRun.Header & TestRun.Rectangle
