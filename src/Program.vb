@@ -56,13 +56,14 @@ Public Module Program
         NewWLineWork.WallMake1D()
         If Hairetsu.stAxis(0).ItWall Is Nothing Then Exit Sub
         NewWLineWork.LineMaxVector()
-        ' KaikoMake searches the centre lines by LineMaxVector's groups X, Y, W and the rest.
-        Hairetsu.XAxisSeg = (From e In Hairetsu.EachLine Where e.Cood = 0 Select e.ItWall).ToArray
-        Hairetsu.YAxisSeg = (From e In Hairetsu.EachLine Where e.Cood = 1 Select e.ItWall).ToArray
-        Hairetsu.WAxisSeg = (From e In Hairetsu.EachLine Where e.Cood = 2 Select e.ItWall).ToArray
-        Hairetsu.NAxisSeg = (From e In Hairetsu.EachLine Where e.Cood > 2 Select e.ItWall).ToArray
         NewWLineWork.HoulakuInteglate()
-        Call New SitsuWork().SitsuMake()
+        Dim NewSitsuWork As New SitsuWork
+        NewSitsuWork.SitsuMake()
+        ' KaikoMake searches the centre lines, cut at their junctions, by LineMaxVector's groups X, Y, W and the rest.
+        Hairetsu.XAxisSeg = (From e In NewSitsuWork.Pieces Where e.Cood = 0 Select e.ItWall).ToArray
+        Hairetsu.YAxisSeg = (From e In NewSitsuWork.Pieces Where e.Cood = 1 Select e.ItWall).ToArray
+        Hairetsu.WAxisSeg = (From e In NewSitsuWork.Pieces Where e.Cood = 2 Select e.ItWall).ToArray
+        Hairetsu.NAxisSeg = (From e In NewSitsuWork.Pieces Where e.Cood > 2 Select e.ItWall).ToArray
         ' Columns and dimension chains run along the outline, which no room closed here.
         If Hairetsu.stWholeSum.PolyLine Is Nothing Then Hairetsu.HashiraFlag = False : Hairetsu.SunpoFlag = False
 

@@ -28,6 +28,8 @@ Public Class SitsuWork
     Private EdA As New List(Of Integer)
     Private EdB As New List(Of Integer)
     Private EdW As New List(Of Double)
+    ''' <summary>The pieces BuildGraph cuts the centre lines into, each with the Cood of its line.</summary>
+    Public ReadOnly Pieces As New List(Of Hairetsu.EACH_LINE)
 
     ''' <summary>
     ''' Computes the rooms and the outline. stSitsu and stYukou are in the same order (rooms sorted
@@ -115,7 +117,7 @@ Public Class SitsuWork
     ''' and stores the pieces as edges between merged points. A repeated piece keeps the larger
     ''' wall thickness.</summary>
     Private Sub BuildGraph()
-        NdX.Clear() : NdY.Clear() : EdA.Clear() : EdB.Clear() : EdW.Clear()
+        NdX.Clear() : NdY.Clear() : EdA.Clear() : EdB.Clear() : EdW.Clear() : Pieces.Clear()
         Dim segs As New List(Of Hairetsu.EACH_LINE)
         If Hairetsu.EachLine IsNot Nothing Then
             For Each e In Hairetsu.EachLine
@@ -149,6 +151,7 @@ Public Class SitsuWork
             For Each t In ts
                 Dim nd = NodeAt(At(a, b, t))
                 If nd <> prev Then
+                    Pieces.Add(New Hairetsu.EACH_LINE With {.ItWall = New Hairetsu.Line With {.StPoint = Node(prev), .EnPoint = Node(nd)}, .Cood = segs(i).Cood})
                     Dim key = Math.Min(nd, prev) & "_" & Math.Max(nd, prev)
                     If known.ContainsKey(key) Then
                         EdW(known(key)) = Math.Max(EdW(known(key)), segs(i).WallWide)
