@@ -184,7 +184,7 @@ Public Class ColumnWork
                 ElseIf Axis = "W" Then
                     SmmLn = SymmtrcLnW
                 Else
-                    SmmLn = SymmtrcLnN
+                    SmmLn = SymmtrcLnW
                 End If
                 i = 0
 
@@ -270,7 +270,7 @@ Public Class ColumnWork
                     ' line. On equal length the last line, found second, is kept.
                     LxDst1 = Math.Sqrt((tqx - tpx) ^ 2 + (tqy - tpy) ^ 2)
                     LxDst2 = Math.Sqrt((RXen - RXst) ^ 2 + (RYen - RYst) ^ 2)
-                    If LxDst2 < LxDst1 Then
+                    If LxDst1 < LxDst2 Then
                         Pxst = tpx
                         PyST = tpy
                         PxDE = tqx

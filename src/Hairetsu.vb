@@ -83,6 +83,7 @@ Public Module Hairetsu
     Public Structure SITSU_NAME
         Public Name As String
         Public Position As Point
+        Public Iland As Integer
     End Structure
 
     Public Structure WHOLE_SUM
@@ -185,7 +186,6 @@ Public Module Hairetsu
     Public SymmtrcLnX As Line
     Public SymmtrcLnY As Line
     Public SymmtrcLnW As Line
-    Public SymmtrcLnN As Line
     Public ClmAxisXY() As CLM_AXIS
     Public ClmAxisWV() As CLM_AXIS
     Public ClmPolyXY() As CLM_POLY

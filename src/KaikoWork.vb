@@ -271,16 +271,19 @@ Public Class KaikoWork
                                             End If
                                         Next
                                     End If
-                                    X20 = ChkPts(0)
-                                    Y20 = ChkPts(1)
                                     ' The mark is rebuilt square to the axis segment with total
                                     ' length CntrLng. The section NewX1..NewY2 spans WallWid/2
                                     ' either side of the opening point along the mark, so a
-                                    ' WallWid of 150 puts each end 75 from the axis.
-                                    X21 = X20 + MyCal.NormalVectorLC(MyCal.VectorToUnitC(MyCal.AxisToVectorC(KisX20, KisY20, KisX30, KisY30))).amtX * CntrLng / 2
-                                    Y21 = Y20 + MyCal.NormalVectorLC(MyCal.VectorToUnitC(MyCal.AxisToVectorC(KisX20, KisY20, KisX30, KisY30))).amtY * CntrLng / 2
-                                    X31 = X20 + MyCal.NormalVectorRC(MyCal.VectorToUnitC(MyCal.AxisToVectorC(KisX20, KisY20, KisX30, KisY30))).amtX * CntrLng / 2
-                                    Y31 = Y20 + MyCal.NormalVectorRC(MyCal.VectorToUnitC(MyCal.AxisToVectorC(KisX20, KisY20, KisX30, KisY30))).amtY * CntrLng / 2
+                                    ' WallWid of 150 puts each end 75 from the axis. A mark that
+                                    ' crosses no segment, as one through a junction, stays as given.
+                                    If JdgFlg = 1 Then
+                                        X20 = ChkPts(0)
+                                        Y20 = ChkPts(1)
+                                        X21 = X20 + MyCal.NormalVectorLC(MyCal.VectorToUnitC(MyCal.AxisToVectorC(KisX20, KisY20, KisX30, KisY30))).amtX * CntrLng / 2
+                                        Y21 = Y20 + MyCal.NormalVectorLC(MyCal.VectorToUnitC(MyCal.AxisToVectorC(KisX20, KisY20, KisX30, KisY30))).amtY * CntrLng / 2
+                                        X31 = X20 + MyCal.NormalVectorRC(MyCal.VectorToUnitC(MyCal.AxisToVectorC(KisX20, KisY20, KisX30, KisY30))).amtX * CntrLng / 2
+                                        Y31 = Y20 + MyCal.NormalVectorRC(MyCal.VectorToUnitC(MyCal.AxisToVectorC(KisX20, KisY20, KisX30, KisY30))).amtY * CntrLng / 2
+                                    End If
                                     NewX1 = X20 + MyCal.VectorToUnitC(MyCal.AxisToVectorC(X20, Y20, X21, Y21)).amtX * WallWid / 2
                                     NewY1 = Y20 + MyCal.VectorToUnitC(MyCal.AxisToVectorC(X20, Y20, X21, Y21)).amtY * WallWid / 2
                                     NewX2 = X20 + MyCal.VectorToUnitC(MyCal.AxisToVectorC(X20, Y20, X31, Y31)).amtX * WallWid / 2
@@ -288,8 +291,9 @@ Public Class KaikoWork
 
                                     ' Clearance is measured on the left and right outlines as they
                                     ' stand before cutting. The cut at the end of this method runs
-                                    ' only after every fitting has been placed.
-                                    If KaikWAdjstFlg Or KaikKisekiFlag Then
+                                    ' only after every fitting has been placed, and only on the
+                                    ' axis segment found above.
+                                    If JdgFlg = 1 AndAlso (KaikWAdjstFlg Or KaikKisekiFlag) Then
                                         '開口幅の調整
                                         r = UBound(stWallSegs)
                                         For k = 0 To r
@@ -1086,7 +1090,7 @@ Public Class KaikoWork
                     ln0 = Math.Sqrt((CntX2 - CntX3) ^ 2 + (CntY2 - CntY3) ^ 2)
                     If ln0 >= 1000 Then
                         ' The other edges use 0.7 between 1500 and 4000.
-                        If ln0 < 4000 And ln0 > 1500 Then AmariSm = 0.7
+                        If ln0 < 4000 And ln0 > 1500 Then AmariSm = 0.7 Else AmariSm = 0.6
                         ArrayCount = 0
                         For Each Pnt In MyCal.AdjustLineSegEdg(CntX2, CntY2, CntX3, CntY3, (1 - AmariSm) / 2 * ln0)
                             Pts(ArrayCount) = Pnt

@@ -29,8 +29,8 @@ Public Class SunpoWork
         ' 角の端末長さ
         UnitSap = 10 / Hairetsu.iScale
         ' 寸法間隔
-        EdgeStX = Hairetsu.XAxis(0).StPoint.ptX - 1000000
-        EdgeStY = Hairetsu.YAxis(0).StPoint.ptX - 1000000
+        If Not Hairetsu.XAxis Is Nothing Then EdgeStX = Hairetsu.XAxis(0).StPoint.ptX - 1000000
+        If Not Hairetsu.YAxis Is Nothing Then EdgeStY = Hairetsu.YAxis(0).StPoint.ptY - 1000000
         ' …左上スタート
         SunpoKr = CSng(0.5 / Hairetsu.iScale)
         ' Ｘ軸寸法の順番を決める

@@ -391,7 +391,7 @@ Public Class TextWork
                         j = 4
                         Echcn = 0
                         iText(j) = Microsoft.VisualBasic.Right(Str, iMoji - iYTksgi(j - 1))
-                        stEnterMojiH(Num2).cn = 0
+                        If Num2 <= UBound(stEnterMojiH) Then stEnterMojiH(Num2).cn = 0
 
                     Else
                         '通常の「cn○」の場合
@@ -762,7 +762,7 @@ Public Class TextWork
 
         Num5 = 0
         ' The last cn line wins. If there is none, Num5 stays 0 and the first remaining line is
-        ' the one replaced.
+        ' the one replaced. Type 0 keeps the line as the file has it.
         For i = 0 To Num2 '書き込み前の元図データの行数を取得
             Str3 = sArrayJ(i)
             If Microsoft.VisualBasic.Left(Str3, 2) = "cn" Then
@@ -770,7 +770,7 @@ Public Class TextWork
             End If
         Next
 
-        sArrayJ(Num5) = "cn" & iCngTxtType
+        If iCngTxtType <> 0 Then sArrayJ(Num5) = "cn" & iCngTxtType
 
         Num5 = 0
         ' Only the first "#" line counts, and the ReDim below keeps it while cutting everything
@@ -1396,9 +1396,6 @@ Public Class TextWork
                                 Num2 = UBound(sArrayJ)
                                 sArrayJ(Num2) = x1 & " " & y1 & " " & x2 & " " & y2
                                 ReDim Preserve sArrayJ(Num2 + 1)
-                                Num2 = UBound(sArrayJ)
-                                sArrayJ(Num2) = x1 & " " & y1 & " " & x2 & " " & y2
-                                ReDim Preserve sArrayJ(Num2 + 1)
 
                                 c1x = x1
                                 c1y = y1
@@ -1962,7 +1959,7 @@ Public Class TextWork
                                 XsnYukouSq = Format(stSitsuArea, "#,###.000000").ToString
                         End Select
                         '有効面積
-                        XsnYukouSq = "(" & XsnYukouSq & "㎡)"
+                        If Jww_u2Flg = 2 Then XsnYukouSq = "(" & XsnYukouSq & "ｍ^u2)" Else XsnYukouSq = "(" & XsnYukouSq & "㎡)"
                         If stSitsu(idx).SitsuName = "" Or SitsuNameFlag = True Then
                             SitsuMojiNumW = (Microsoft.VisualBasic.Len(XsnYukouSq) * siTxtTypeW / 2) / iScale / 2
                             ' In arithmetic a True SquareFlag counts as -1, so when the floor area
@@ -2039,7 +2036,7 @@ Public Class TextWork
                         StsNm = stSitsuName(idx).Name
                         SitsuMojiNumW = (Microsoft.VisualBasic.Len(StsNm) * siTxtTypeW / iScale) / 2
                         SitsuMojiNumH = (siTxtTypeH / iScale) / 2 - ((siTxtTypeH / iScale) * sgSitsuH) + (sgSitsuV * ((siTxtTypeH / iScale) * sgSitsuH) / 2)
-                        If stSitsu(idx).Iland = 1 Then
+                        If stSitsuName(idx).Iland = 1 Then
                             XPoint = stSitsuName(idx).Position.ptX
                             YPoint = stSitsuName(idx).Position.ptY - (siTxtTypeH / iScale) * 1.25
                         Else

@@ -453,12 +453,14 @@ Skip1:
         Dim cntt As Integer
 
         lIndex = UBound(Hairetsu.stAxis)
-        ' i is still 0 here, so only the first axis is checked for a missing wall list.
-        If Hairetsu.stAxis(i).ItWall Is Nothing Then
-            MessageBox.Show("壁厚が0か構成要素がありません。壁の作成を中止します。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            Application.Exit()
-            Exit Sub
-        End If
+        ' Every axis needs a wall list.
+        For i = 0 To lIndex
+            If Hairetsu.stAxis(i).ItWall Is Nothing Then
+                MessageBox.Show("壁厚が0か構成要素がありません。壁の作成を中止します。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Application.Exit()
+                Exit Sub
+            End If
+        Next
         ' Only pieces no longer than 1500 can become openings.
         Dim SkipLength As Single = 1500
 
@@ -482,7 +484,6 @@ Skip1:
 
                 jdg = 0
                 ' A short piece qualifies only if it crosses a piece longer than 600 in some axis.
-                ' The k <> j test compares indices that may belong to different axes.
                 If Dist1 <= SkipLength Then
                     For tU = 0 To UBound(Hairetsu.stAxis) '配列の個数でループ
                         For k = 0 To UBound(Hairetsu.stAxis(tU).ItWall) '配列の個数でループ
@@ -493,7 +494,7 @@ Skip1:
                             Dist2 = Math.Sqrt((tStpX - tEnpX) ^ 2 + (tStpY - tEnpY) ^ 2) '各X軸構成要素の距離
 
                             '線の重なり
-                            If k <> j And Hairetsu.MyCal.JdgLineIntSec(StpX, StpY, EnpX, EnpY, tStpX, tStpY, tEnpX, tEnpY) = True And Dist2 > 600 Then '長さが600以下ならスキップ
+                            If (tU <> i Or k <> j) And Hairetsu.MyCal.JdgLineIntSec(StpX, StpY, EnpX, EnpY, tStpX, tStpY, tEnpX, tEnpY) = True And Dist2 > 600 Then '長さが600以下ならスキップ
                                 ' CPnts now receives the crossing point and cntt the axis it was
                                 ' found in. That crossing point is stored as the opening's
                                 ' position.

@@ -31,6 +31,18 @@ Public Class ColumnDimensionTests
     End Sub
 
     <Fact>
+    Public Sub ShorterEndAxisOnTheOutlineIsTheBase()
+        Using t As New TestRun
+            ' An L: the end wall at x = 6000 is 2000 long, the one at x = 0 is 4000, so the
+            ' pitch search runs from x = 6000 and its middle column falls at x = 1500.
+            Dim L = TestRun.Header & " 0 0 6000 0" & vbLf & " 6000 0 6000 2000" & vbLf & " 6000 2000 3000 2000" & vbLf &
+                " 3000 2000 3000 4000" & vbLf & " 3000 4000 0 4000" & vbLf & " 0 4000 0 0" & vbLf
+            Assert.Equal(New String() {"6000 2000", "6000 0", "3000 4000", "3000 2000", "1500 4000", "1500 0", "0 4000", "0 0"},
+                         Centres(t.Run(L, "HashiraFlag=True", "ClmnAutoModeX=1", "ClmnAutoModeY=1")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SavedLayoutFollowsTheMovedPlan()
         Using t As New TestRun
             Dim Fresh = Centres(t.Run(TwoBays(0, 0), "HashiraFlag=True", "ClmSpanX=2000", "ClmSpanY=3000"))

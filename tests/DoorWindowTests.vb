@@ -30,6 +30,9 @@ Public Class DoorWindowTests
             ' The mark's wall runs from the corner to the inner wall at x = 3000: its middle is 1500.
             Dim Out = t.Run(MarkedFile.Replace(" 1500 -500 1500 500", " 3000 0 3000 4000" & vbLf & " 1300 -500 1300 500"), "KaikoFlag=True", "KaikModMFlag=True")
             Assert.Equal("1900 0 1100 0", Out(Out.Length - 2))
+            ' A mark through the junction crosses neither piece and keeps its own place.
+            Out = t.Run(MarkedFile.Replace(" 1500 -500 1500 500", " 3000 0 3000 4000" & vbLf & " 3000 -500 3000 500"), "KaikoFlag=True", "KaikModMFlag=True")
+            Assert.Equal("2600 0 3400 0", Out(Out.Length - 2))
         End Using
     End Sub
 

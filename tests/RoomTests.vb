@@ -94,9 +94,13 @@ Public Class RoomLabelTests
     <Fact>
     Public Sub AreasNamesAndEffectiveAreasAreWritten()
         Using t As New TestRun
-            Dim Labels = t.Run(TwoRoomFile, "ReplaceSquareFlag=True", "YukouFlag=True", "ReplaceSitsuNameFlag=True").
-                Where(Function(s) s.StartsWith("ch ")).Select(Function(s) s.Substring(s.IndexOf(""""c) + 1))
+            Dim Out = t.Run(TwoRoomFile, "ReplaceSquareFlag=True", "YukouFlag=True", "ReplaceSitsuNameFlag=True")
+            Dim Labels = Out.Where(Function(s) s.StartsWith("ch ")).Select(Function(s) s.Substring(s.IndexOf(""""c) + 1))
             Assert.Equal(New String() {"12.00㎡", "12.00㎡", "(10.97㎡)", "(10.97㎡)", "LDK", ""}, Labels)
+            ' Text type 0 keeps the file's cn3.
+            Assert.Equal("cn3", Out(6))
+            ' A sized text type after the last text is read without a text to hold it.
+            Assert.Contains(t.Run(TwoRoomFile & "cn0 5 5 0 1" & vbLf, "ReplaceSitsuNameFlag=True"), Function(s) s.EndsWith("""LDK"))
         End Using
     End Sub
 

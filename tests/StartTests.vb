@@ -10,7 +10,7 @@ Public Class StartTests
             Assert.Equal(New String() {"lg0", "ly0",
                 "75 75 5925 75", "-75 -75 6075 -75", "5925 75 5925 3925", "6075 -75 6075 4075",
                 "5925 3925 75 3925", "6075 4075 -75 4075", "75 3925 75 75", "-75 4075 -75 -75", "#"},
-                Out.Skip(Array.IndexOf(Out, "cn0") + 1))
+                Out.Skip(Array.IndexOf(Out, "cn3") + 1))
         End Using
     End Sub
 
