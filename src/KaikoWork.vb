@@ -696,18 +696,18 @@ Public Class KaikoWork
                                     stTategu(DelCnt).KisekiLn1.StPoint.ptY = KisY31
                                     stTategu(DelCnt).KisekiLn1.EnPoint.ptX = Pts(0)
                                     stTategu(DelCnt).KisekiLn1.EnPoint.ptY = Pts(1)
+                                    n = 0
+                                    ' This is the second leaf, of length rds2, on the opposite jamb
+                                    ' line.
+                                    For Each Pnt In MyCal.LineSegExtend(CntX2, CntY2, CntX3, CntY3, rds2)
+                                        Pts(n) = Pnt
+                                        n += 1
+                                    Next
+                                    stTategu(DelCnt).KisekiLn2.StPoint.ptX = CntX3 '円弧　建具
+                                    stTategu(DelCnt).KisekiLn2.StPoint.ptY = CntY3
+                                    stTategu(DelCnt).KisekiLn2.EnPoint.ptX = Pts(0)
+                                    stTategu(DelCnt).KisekiLn2.EnPoint.ptY = Pts(1)
                                 End If
-                                n = 0
-                                ' This is the second leaf, of length rds2, on the opposite jamb
-                                ' line.
-                                For Each Pnt In MyCal.LineSegExtend(CntX2, CntY2, CntX3, CntY3, rds2)
-                                    Pts(n) = Pnt
-                                    n += 1
-                                Next
-                                stTategu(DelCnt).KisekiLn2.StPoint.ptX = CntX3 '円弧　建具
-                                stTategu(DelCnt).KisekiLn2.StPoint.ptY = CntY3
-                                stTategu(DelCnt).KisekiLn2.EnPoint.ptX = Pts(0)
-                                stTategu(DelCnt).KisekiLn2.EnPoint.ptY = Pts(1)
                                 DelCnt += 1
                             End If
                         Next

@@ -343,9 +343,9 @@ Skip1:
         ReDim Hairetsu.WAxis(k - 1)
         ReDim Hairetsu.VAxis(m - 1)
 
-        ' This total subtracts only groups 0 to 2 from the slot count, so group 3 lines and unused
+        ' This total subtracts groups 0 to 3 from the slot count, so only group 4 lines and unused
         ' slots stay in it.
-        Hairetsu.NAxisNum = Hairetsu.LineSum + 1 - ScrPnt - SunpoPoint - k
+        Hairetsu.NAxisNum = Hairetsu.LineSum + 1 - ScrPnt - SunpoPoint - k - m
 
         ' Each group's distances are sorted in ascending order. A line's rank in this list becomes
         ' its Number.
