@@ -449,7 +449,6 @@ Skip1:
         Dim tStpX, tStpY, tEnpX, tEnpY, Dist1, Dist2 As Double
         Dim jdg As Integer
         Dim RPnts(3), LPnts(3), CPnts(3) As Double
-        Dim tVal, tVal2 As Double
         Dim cntt As Integer
 
         lIndex = UBound(Hairetsu.stAxis)
@@ -476,8 +475,7 @@ Skip1:
                 Dist1 = Math.Sqrt((EnpX - StpX) ^ 2 + (EnpY - StpY) ^ 2) '各X軸構成要素の距離
                 a = 0
                 For Each Val In Hairetsu.MyCal.AdjustLineSegCnt(StpX, StpY, EnpX, EnpY, Dist1 / 2)
-                    tVal = CDbl(Val)
-                    CPnts(a) = tVal
+                    CPnts(a) = Val
                     a = a + 1
                 Next
                 tStpX = CPnts(0) : tStpY = CPnts(1) : tEnpX = CPnts(2) : tEnpY = CPnts(3)
@@ -501,8 +499,7 @@ Skip1:
                                 jdg = 1
                                 a = 0
                                 For Each Val In Hairetsu.MyCal.LineIntSec(StpX, StpY, EnpX, EnpY, tStpX, tStpY, tEnpX, tEnpY)
-                                    tVal2 = CDbl(Val)
-                                    CPnts(a) = tVal2
+                                    CPnts(a) = Val
                                     a = a + 1
                                 Next
                                 cntt = tU
@@ -565,8 +562,7 @@ Skip1:
                     ' Each face lies Wid/2 from the centre line. A 120 thick wall gives two faces
                     ' 60 to either side.
                     For Each Val In Hairetsu.MyCal.VecParaMoveLeft(StpX, StpY, EnpX, EnpY, Wid / 2)
-                        tVal = CDbl(Val)
-                        RPnts(a) = tVal
+                        RPnts(a) = Val
                         a = a + 1
                     Next
                     Hairetsu.stWalls(b).ItWallL.StPoint.ptX = RPnts(0)
@@ -576,8 +572,7 @@ Skip1:
 
                     a = 0
                     For Each Val In Hairetsu.MyCal.VecParaMoveRight(StpX, StpY, EnpX, EnpY, Wid / 2)
-                        tVal = CDbl(Val)
-                        RPnts(a) = tVal
+                        RPnts(a) = Val
                         a = a + 1
                     Next
                     Hairetsu.stWalls(b).ItWallR.StPoint.ptX = RPnts(0)
@@ -610,7 +605,6 @@ Skip1:
         Dim jdg1, jdg2, jdg3, jdg4 As Integer
         Dim LStFlg, LEnFlg, RStFlg, REnFlg As Integer
         Dim LPnts(3), RPnts(3) As Double
-        Dim tVal As Double
         Dim JoinParts As Single
 
         ' stWallSegs, stAddEdgLines and stAddTrmLines get one slot per EachLine entry; ReDim
@@ -663,8 +657,7 @@ Skip1:
                         If Hairetsu.MyCal.JdgLineIntSec2(WpStpXL, WpStpYL, WpEnpXL, WpEnpYL, StpXL, StpYL, EnpXL, EnpYL) = True Then
                             m = 0
                             For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXL, WpStpYL, WpEnpXL, WpEnpYL, StpXL, StpYL, EnpXL, EnpYL)
-                                tVal = CDbl(Val)
-                                LPnts(m) = tVal
+                                LPnts(m) = Val
                                 m = m + 1
                             Next
                             LineIntSec(k).ptX = LPnts(0)
@@ -676,8 +669,7 @@ Skip1:
                         If Hairetsu.MyCal.JdgLineIntSec2(WpStpXL, WpStpYL, WpEnpXL, WpEnpYL, StpXR, StpYR, EnpXR, EnpYR) = True Then
                             m = 0
                             For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXL, WpStpYL, WpEnpXL, WpEnpYL, StpXR, StpYR, EnpXR, EnpYR)
-                                tVal = CDbl(Val)
-                                LPnts(m) = tVal
+                                LPnts(m) = Val
                                 m = m + 1
                             Next
                             LineIntSec(k).ptX = LPnts(0)
@@ -746,8 +738,7 @@ Skip1:
                                 ' of both thicknesses. For Wid 100 and WidJ 150, the face grows by
                                 ' 125.
                                 For Each Val In Hairetsu.MyCal.LineSegExtend(EnpXL, EnpYL, StpXL, StpYL, (Wid + WidJ) / 2)
-                                    tVal = CDbl(Val)
-                                    LPnts(a) = tVal
+                                    LPnts(a) = Val
                                     a = a + 1
                                 Next
                             Else
@@ -757,8 +748,7 @@ Skip1:
                             If EvalEn = 1 Then
                                 a = 0
                                 For Each Val In Hairetsu.MyCal.LineSegExtend(StpXL, StpYL, EnpXL, EnpYL, (Wid + WidJ) / 2)
-                                    tVal = CDbl(Val)
-                                    RPnts(a) = tVal
+                                    RPnts(a) = Val
                                     a = a + 1
                                 Next
                             Else
@@ -771,8 +761,7 @@ Skip1:
                             If Hairetsu.MyCal.JdgLineIntSec2(WpStpXL, WpStpYL, WpEnpXL, WpEnpYL, LPnts(0), LPnts(1), RPnts(0), RPnts(1)) = True Then
                                 m = 0
                                 For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXL, WpStpYL, WpEnpXL, WpEnpYL, LPnts(0), LPnts(1), RPnts(0), RPnts(1))
-                                    tVal = CDbl(Val)
-                                    RPnts(m) = tVal
+                                    RPnts(m) = Val
                                     m = m + 1
                                 Next
                                 LineIntSec(k).ptX = RPnts(0)
@@ -786,8 +775,7 @@ Skip1:
                             If Hairetsu.MyCal.JdgLineIntSec2(WpStpXL, WpStpYL, WpEnpXL, WpEnpYL, StpXL, StpYL, EnpXL, EnpYL) = True Then
                                 m = 0
                                 For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXL, WpStpYL, WpEnpXL, WpEnpYL, StpXL, StpYL, EnpXL, EnpYL)
-                                    tVal = CDbl(Val)
-                                    RPnts(m) = tVal
+                                    RPnts(m) = Val
                                     m = m + 1
                                 Next
                                 LineIntSec(k).ptX = RPnts(0)
@@ -833,8 +821,7 @@ Skip1:
                             If EvalSt = 1 Then
                                 a = 0
                                 For Each Val In Hairetsu.MyCal.LineSegExtend(EnpXR, EnpYR, StpXR, StpYR, (Wid + WidJ) / 2)
-                                    tVal = CDbl(Val)
-                                    LPnts(a) = tVal
+                                    LPnts(a) = Val
                                     a = a + 1
                                 Next
                             Else
@@ -844,8 +831,7 @@ Skip1:
                             If EvalEn = 1 Then
                                 a = 0
                                 For Each Val In Hairetsu.MyCal.LineSegExtend(StpXR, StpYR, EnpXR, EnpYR, (Wid + WidJ) / 2)
-                                    tVal = CDbl(Val)
-                                    RPnts(a) = tVal
+                                    RPnts(a) = Val
                                     a = a + 1
                                 Next
                             Else
@@ -855,8 +841,7 @@ Skip1:
                             If Hairetsu.MyCal.JdgLineIntSec2(WpStpXL, WpStpYL, WpEnpXL, WpEnpYL, LPnts(0), LPnts(1), RPnts(0), RPnts(1)) = True Then
                                 m = 0
                                 For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXL, WpStpYL, WpEnpXL, WpEnpYL, LPnts(0), LPnts(1), RPnts(0), RPnts(1))
-                                    tVal = CDbl(Val)
-                                    RPnts(m) = tVal
+                                    RPnts(m) = Val
                                     m = m + 1
                                 Next
                                 LineIntSec(k).ptX = RPnts(0)
@@ -868,8 +853,7 @@ Skip1:
                             If Hairetsu.MyCal.JdgLineIntSec2(WpStpXL, WpStpYL, WpEnpXL, WpEnpYL, StpXR, StpYR, EnpXR, EnpYR) = True Then
                                 m = 0
                                 For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXL, WpStpYL, WpEnpXL, WpEnpYL, StpXR, StpYR, EnpXR, EnpYR)
-                                    tVal = CDbl(Val)
-                                    RPnts(m) = tVal
+                                    RPnts(m) = Val
                                     m = m + 1
                                 Next
                                 LineIntSec(k).ptX = RPnts(0)
@@ -1106,8 +1090,7 @@ Skip1:
                         If Hairetsu.MyCal.JdgLineIntSec2(WpStpXR, WpStpYR, WpEnpXR, WpEnpYR, StpXL, StpYL, EnpXL, EnpYL) = True Then
                             m = 0
                             For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXR, WpStpYR, WpEnpXR, WpEnpYR, StpXL, StpYL, EnpXL, EnpYL)
-                                tVal = CDbl(Val)
-                                LPnts(m) = tVal
+                                LPnts(m) = Val
                                 m = m + 1
                             Next
                             LineIntSec(k).ptX = LPnts(0)
@@ -1119,8 +1102,7 @@ Skip1:
                         If Hairetsu.MyCal.JdgLineIntSec2(WpStpXR, WpStpYR, WpEnpXR, WpEnpYR, StpXR, StpYR, EnpXR, EnpYR) = True Then
                             m = 0
                             For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXR, WpStpYR, WpEnpXR, WpEnpYR, StpXR, StpYR, EnpXR, EnpYR)
-                                tVal = CDbl(Val)
-                                LPnts(m) = tVal
+                                LPnts(m) = Val
                                 m = m + 1
                             Next
                             LineIntSec(k).ptX = LPnts(0)
@@ -1177,8 +1159,7 @@ Skip1:
                             If EvalSt = 1 Then
                                 a = 0
                                 For Each Val In Hairetsu.MyCal.LineSegExtend(EnpXL, EnpYL, StpXL, StpYL, (Wid + WidJ) / 2)
-                                    tVal = CDbl(Val)
-                                    LPnts(a) = tVal
+                                    LPnts(a) = Val
                                     a = a + 1
                                 Next
                             Else
@@ -1188,8 +1169,7 @@ Skip1:
                             If EvalEn = 1 Then
                                 a = 0
                                 For Each Val In Hairetsu.MyCal.LineSegExtend(StpXL, StpYL, EnpXL, EnpYL, (Wid + WidJ) / 2)
-                                    tVal = CDbl(Val)
-                                    RPnts(a) = tVal
+                                    RPnts(a) = Val
                                     a = a + 1
                                 Next
                             Else
@@ -1199,8 +1179,7 @@ Skip1:
                             If Hairetsu.MyCal.JdgLineIntSec2(WpStpXR, WpStpYR, WpEnpXR, WpEnpYR, LPnts(0), LPnts(1), RPnts(0), RPnts(1)) = True Then
                                 m = 0
                                 For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXR, WpStpYR, WpEnpXR, WpEnpYR, LPnts(0), LPnts(1), RPnts(0), RPnts(1))
-                                    tVal = CDbl(Val)
-                                    RPnts(m) = tVal
+                                    RPnts(m) = Val
                                     m = m + 1
                                 Next
                                 LineIntSec(k).ptX = RPnts(0)
@@ -1212,8 +1191,7 @@ Skip1:
                             If Hairetsu.MyCal.JdgLineIntSec2(WpStpXR, WpStpYR, WpEnpXR, WpEnpYR, StpXL, StpYL, EnpXL, EnpYL) = True Then
                                 m = 0
                                 For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXR, WpStpYR, WpEnpXR, WpEnpYR, StpXL, StpYL, EnpXL, EnpYL)
-                                    tVal = CDbl(Val)
-                                    RPnts(m) = tVal
+                                    RPnts(m) = Val
                                     m = m + 1
                                 Next
                                 LineIntSec(k).ptX = RPnts(0)
@@ -1257,8 +1235,7 @@ Skip1:
                             If EvalSt = 1 Then
                                 a = 0
                                 For Each Val In Hairetsu.MyCal.LineSegExtend(EnpXR, EnpYR, StpXR, StpYR, (Wid + WidJ) / 2)
-                                    tVal = CDbl(Val)
-                                    LPnts(a) = tVal
+                                    LPnts(a) = Val
                                     a = a + 1
                                 Next
                             Else
@@ -1268,8 +1245,7 @@ Skip1:
                             If EvalEn = 1 Then
                                 a = 0
                                 For Each Val In Hairetsu.MyCal.LineSegExtend(StpXR, StpYR, EnpXR, EnpYR, (Wid + WidJ) / 2)
-                                    tVal = CDbl(Val)
-                                    RPnts(a) = tVal
+                                    RPnts(a) = Val
                                     a = a + 1
                                 Next
                             Else
@@ -1279,8 +1255,7 @@ Skip1:
                             If Hairetsu.MyCal.JdgLineIntSec2(WpStpXR, WpStpYR, WpEnpXR, WpEnpYR, LPnts(0), LPnts(1), RPnts(0), RPnts(1)) = True Then
                                 m = 0
                                 For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXR, WpStpYR, WpEnpXR, WpEnpYR, LPnts(0), LPnts(1), RPnts(0), RPnts(1))
-                                    tVal = CDbl(Val)
-                                    RPnts(m) = tVal
+                                    RPnts(m) = Val
                                     m = m + 1
                                 Next
                                 LineIntSec(k).ptX = RPnts(0)
@@ -1292,8 +1267,7 @@ Skip1:
                             If Hairetsu.MyCal.JdgLineIntSec2(WpStpXR, WpStpYR, WpEnpXR, WpEnpYR, StpXR, StpYR, EnpXR, EnpYR) = True Then
                                 m = 0
                                 For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXR, WpStpYR, WpEnpXR, WpEnpYR, StpXR, StpYR, EnpXR, EnpYR)
-                                    tVal = CDbl(Val)
-                                    RPnts(m) = tVal
+                                    RPnts(m) = Val
                                     m = m + 1
                                 Next
                                 LineIntSec(k).ptX = RPnts(0)
@@ -1474,8 +1448,7 @@ Skip1:
                 EnpYR = EnpY0R
                 a = 0
                 For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXL, WpStpYL, WpEnpXL, WpEnpYL, StpXR, StpYR, EnpXR, EnpYR) '通常の線分
-                    tVal = CDbl(Val)
-                    LPnts(a) = tVal
+                    LPnts(a) = Val
                     a = a + 1
                 Next
                 ' Distance from the left face start to where the face line meets the first saved
@@ -1489,8 +1462,7 @@ Skip1:
 
                 a = 0
                 For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXL, WpStpYL, WpEnpXL, WpEnpYL, StpXL, StpYL, EnpXL, EnpYL) '通常の線分
-                    tVal = CDbl(Val)
-                    RPnts(a) = tVal
+                    RPnts(a) = Val
                     a = a + 1
                 Next
                 Dist2 = Math.Sqrt((WpStpXL - RPnts(0)) ^ 2 + (WpStpYL - RPnts(1)) ^ 2)
@@ -1520,8 +1492,7 @@ Skip1:
                 EnpYR = EnpY0R
                 a = 0
                 For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXL, WpStpYL, WpEnpXL, WpEnpYL, StpXR, StpYR, EnpXR, EnpYR) '通常の線分
-                    tVal = CDbl(Val)
-                    LPnts(a) = tVal
+                    LPnts(a) = Val
                     a = a + 1
                 Next
                 Dist1 = Math.Sqrt((WpEnpXL - LPnts(0)) ^ 2 + (WpEnpYL - LPnts(1)) ^ 2)
@@ -1533,8 +1504,7 @@ Skip1:
 
                 a = 0
                 For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXL, WpStpYL, WpEnpXL, WpEnpYL, StpXL, StpYL, EnpXL, EnpYL) '通常の線分
-                    tVal = CDbl(Val)
-                    RPnts(a) = tVal
+                    RPnts(a) = Val
                     a = a + 1
                 Next
                 Dist2 = Math.Sqrt((WpEnpXL - RPnts(0)) ^ 2 + (WpEnpYL - RPnts(1)) ^ 2)
@@ -1561,8 +1531,7 @@ Skip1:
                 EnpYL = DsdY
                 a = 0
                 For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXR, WpStpYR, WpEnpXR, WpEnpYR, StpXL, StpYL, EnpXL, EnpYL) '通常の線分
-                    tVal = CDbl(Val)
-                    LPnts(a) = tVal
+                    LPnts(a) = Val
                     a = a + 1
                 Next
                 Dist1 = Math.Sqrt((WpStpXR - LPnts(0)) ^ 2 + (WpStpYR - LPnts(1)) ^ 2)
@@ -1574,8 +1543,7 @@ Skip1:
 
                 a = 0
                 For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXR, WpStpYR, WpEnpXR, WpEnpYR, StpXR, StpYR, EnpXR, EnpYR) '通常の線分
-                    tVal = CDbl(Val)
-                    RPnts(a) = tVal
+                    RPnts(a) = Val
                     a = a + 1
                 Next
                 Dist2 = Math.Sqrt((WpStpXR - RPnts(0)) ^ 2 + (WpStpYR - RPnts(1)) ^ 2)
@@ -1600,8 +1568,7 @@ Skip1:
                 EnpYR = EnpY0
                 a = 0
                 For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXR, WpStpYR, WpEnpXR, WpEnpYR, StpXR, StpYR, EnpXR, EnpYR) '通常の線分
-                    tVal = CDbl(Val)
-                    LPnts(a) = tVal
+                    LPnts(a) = Val
                     a = a + 1
                 Next
                 Dist1 = Math.Sqrt((WpEnpXR - LPnts(0)) ^ 2 + (WpEnpYR - LPnts(1)) ^ 2)
@@ -1613,8 +1580,7 @@ Skip1:
 
                 a = 0
                 For Each Val In Hairetsu.MyCal.LineIntSec(WpStpXR, WpStpYR, WpEnpXR, WpEnpYR, StpXL, StpYL, EnpXL, EnpYL) '通常の線分
-                    tVal = CDbl(Val)
-                    RPnts(a) = tVal
+                    RPnts(a) = Val
                     a = a + 1
                 Next
                 Dist2 = Math.Sqrt((WpEnpXR - RPnts(0)) ^ 2 + (WpEnpYR - RPnts(1)) ^ 2)
