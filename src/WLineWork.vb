@@ -17,7 +17,7 @@ Public Class WLineWork
     ''' input array is not changed.
     ''' </summary>
     Public Function RowCangePnt(ColumnPnt() As Hairetsu.Point, X0 As Double, Y0 As Double) As Hairetsu.Point()
-        Dim i, j, lIndex, unn As Integer
+        Dim i, j, lIndex, MinIdx As Integer
         Dim XX, YY, XX0, YY0, dsd, DsdMn As Double
         Dim ComList As New List(Of Integer)
         Dim ReValuePnt() As Hairetsu.Point
@@ -33,19 +33,19 @@ Public Class WLineWork
                     XX = ColumnPnt(i).ptX
                     YY = ColumnPnt(i).ptY
                     ' A point at exactly (0,0) counts as an empty slot. If no candidate remains in
-                    ' a pass, unn, XX0 and YY0 keep the previous pass's values, so that slot
+                    ' a pass, MinIdx, XX0 and YY0 keep the previous pass's values, so that slot
                     ' repeats the previous point.
                     If Not (XX = 0 And YY = 0) Then
                         dsd = Math.Sqrt((XX - X0) ^ 2 + (YY - Y0) ^ 2)
                         If dsd < DsdMn Then
                             DsdMn = dsd
                             XX0 = XX : YY0 = YY
-                            unn = i
+                            MinIdx = i
                         End If
                     End If
                 End If
             Next
-            ComList.Add(unn)
+            ComList.Add(MinIdx)
             ReValuePnt(j).ptX = XX0
             ReValuePnt(j).ptY = YY0
         Next
@@ -58,7 +58,7 @@ Public Class WLineWork
     ''' order.
     ''' </summary>
     Public Function RowCangeLine(Val() As Double) As Double()
-        Dim i, j, lIndex, unn As Integer
+        Dim i, j, lIndex, MinIdx As Integer
         Dim Val0, MinVal As Double
         Dim ComList As New List(Of Integer)
         Dim ReValueLine() As Double
@@ -74,12 +74,12 @@ Public Class WLineWork
                 If Not ComList.Contains(i) Then
                     If Val(i) < MinVal Then
                         MinVal = Val(i)
-                        unn = i
+                        MinIdx = i
                         Val0 = Val(i)
                     End If
                 End If
             Next
-            ComList.Add(unn)
+            ComList.Add(MinIdx)
             ReValueLine(j) = Val0
         Next
         ComList.Clear()
@@ -93,18 +93,17 @@ Public Class WLineWork
     ''' is near-vertical.
     ''' </summary>
     Public Sub LineMaxVector()
-        Dim i, j, k, m, lIndex, ScrPnt, SunpoPoint, cnt As Integer
+        Dim i, j, k, m, lIndex, XNum, YNum, cnt As Integer
         Dim StpX, StpY, EnpX, EnpY As Double
         Dim ComList As New List(Of Integer) '一応LIST
         Dim ComList2 As New List(Of Integer) '一応LIST
         Dim ComList3 As New List(Of Integer) '一応LIST
         Dim ComList4 As New List(Of Integer) '一応LIST
         Dim ComList5 As New List(Of Integer) '一応LIST
-        Dim Degree As Double
+        Dim Pi As Double
 
-        ' Degree holds π, so +Degree and -Degree below mean opposite directions, and Degree * 2 is
-        ' a full turn.
-        Degree = Math.Atan(1) * 4
+        ' +Pi and -Pi below mean opposite directions, and Pi * 2 is a full turn.
+        Pi = Math.Atan(1) * 4
         ' One slot per centre line. Slots after the last copied line keep default values.
         ReDim Hairetsu.EachLine(Hairetsu.LineSum)
 
@@ -140,7 +139,7 @@ Public Class WLineWork
 
                 ' An angle within 0.0001 of 2π is stored as 0, so a full turn and zero fall into
                 ' the same group.
-                If Math.Abs(Hairetsu.MyCal.SegAngfrmOrgn(StpX, StpY, EnpX, EnpY) - Degree * 2) < 0.0001 Then
+                If Math.Abs(Hairetsu.MyCal.SegAngfrmOrgn(StpX, StpY, EnpX, EnpY) - Pi * 2) < 0.0001 Then
                     Hairetsu.EachLine(m).LineAng = 0
                 Else
                     Hairetsu.EachLine(m).LineAng = Hairetsu.MyCal.SegAngfrmOrgn(StpX, StpY, EnpX, EnpY)
@@ -168,7 +167,7 @@ Skip1:
                     ' Directions match within 0.01, or when they differ by π, so a line and its
                     ' reversed copy share a group. cnt excludes line i itself, so a direction with
                     ' one line counts 0.
-                    If i <> j And (Math.Abs(Hairetsu.EachLine(i).LineAng - Hairetsu.EachLine(j).LineAng) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (Hairetsu.EachLine(j).LineAng + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (Hairetsu.EachLine(j).LineAng - Degree)) < 0.01) Then
+                    If i <> j And (Math.Abs(Hairetsu.EachLine(i).LineAng - Hairetsu.EachLine(j).LineAng) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (Hairetsu.EachLine(j).LineAng + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (Hairetsu.EachLine(j).LineAng - Pi)) < 0.01) Then
                         cnt = cnt + 1
                         ComList.Add(j)
                     End If
@@ -227,8 +226,8 @@ Skip1:
         Next
 
         lIndex = UBound(Hairetsu.EachLine)
-        ScrPnt = 0
-        SunpoPoint = 0
+        XNum = 0
+        YNum = 0
         k = 0
         m = 0
         ' A main direction whose RadToDeg value lies within 30 of ±90 or ±270 becomes group 0.
@@ -236,19 +235,19 @@ Skip1:
         ' near-vertical, groups follow count order.
         If Hairetsu.MyCal.RadToDeg(DsdBS0) >= 60 And Hairetsu.MyCal.RadToDeg(DsdBS0) <= 120 Or Hairetsu.MyCal.RadToDeg(DsdBS0) >= 240 And Hairetsu.MyCal.RadToDeg(DsdBS0) <= 300 Or Hairetsu.MyCal.RadToDeg(DsdBS0) >= -120 And Hairetsu.MyCal.RadToDeg(DsdBS0) <= -60 Or Hairetsu.MyCal.RadToDeg(DsdBS0) >= -300 And Hairetsu.MyCal.RadToDeg(DsdBS0) <= -240 Then
             For i = 0 To lIndex
-                If Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS0) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS0 + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS0 - Degree)) < 0.01 Then
+                If Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS0) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS0 + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS0 - Pi)) < 0.01 Then
                     Hairetsu.EachLine(i).Cood = 0
-                    WallLG0(ScrPnt) = Hairetsu.EachLine(i).DsdFrmBS
-                    ScrPnt = ScrPnt + 1
-                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS1) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS1 + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS1 - Degree)) < 0.01 Then
+                    WallLG0(XNum) = Hairetsu.EachLine(i).DsdFrmBS
+                    XNum = XNum + 1
+                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS1) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS1 + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS1 - Pi)) < 0.01 Then
                     Hairetsu.EachLine(i).Cood = 1
-                    WallLG1(SunpoPoint) = Hairetsu.EachLine(i).DsdFrmBS
-                    SunpoPoint = SunpoPoint + 1
-                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS2) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS2 + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS2 - Degree)) < 0.01 Then
+                    WallLG1(YNum) = Hairetsu.EachLine(i).DsdFrmBS
+                    YNum = YNum + 1
+                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS2) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS2 + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS2 - Pi)) < 0.01 Then
                     Hairetsu.EachLine(i).Cood = 2
                     WallLG2(k) = Hairetsu.EachLine(i).DsdFrmBS
                     k = k + 1
-                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS3) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS3 + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS3 - Degree)) < 0.01 Then
+                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS3) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS3 + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS3 - Pi)) < 0.01 Then
                     Hairetsu.EachLine(i).Cood = 3
                     WallLG3(m) = Hairetsu.EachLine(i).DsdFrmBS
                     m = m + 1
@@ -259,19 +258,19 @@ Skip1:
             Next
         ElseIf Hairetsu.MyCal.RadToDeg(DsdBS1) >= 60 And Hairetsu.MyCal.RadToDeg(DsdBS1) <= 120 Or Hairetsu.MyCal.RadToDeg(DsdBS1) >= 240 And Hairetsu.MyCal.RadToDeg(DsdBS1) <= 300 Or Hairetsu.MyCal.RadToDeg(DsdBS1) >= -120 And Hairetsu.MyCal.RadToDeg(DsdBS1) <= -60 Or Hairetsu.MyCal.RadToDeg(DsdBS1) >= -300 And Hairetsu.MyCal.RadToDeg(DsdBS1) <= -240 Then
             For i = 0 To lIndex
-                If Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS0) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS0 + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS0 - Degree)) < 0.01 Then
+                If Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS0) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS0 + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS0 - Pi)) < 0.01 Then
                     Hairetsu.EachLine(i).Cood = 1
-                    WallLG1(SunpoPoint) = Hairetsu.EachLine(i).DsdFrmBS
-                    SunpoPoint = SunpoPoint + 1
-                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS1) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS1 + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS1 - Degree)) < 0.01 Then
+                    WallLG1(YNum) = Hairetsu.EachLine(i).DsdFrmBS
+                    YNum = YNum + 1
+                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS1) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS1 + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS1 - Pi)) < 0.01 Then
                     Hairetsu.EachLine(i).Cood = 0
-                    WallLG0(ScrPnt) = Hairetsu.EachLine(i).DsdFrmBS
-                    ScrPnt = ScrPnt + 1
-                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS2) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS2 + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS2 - Degree)) < 0.01 Then
+                    WallLG0(XNum) = Hairetsu.EachLine(i).DsdFrmBS
+                    XNum = XNum + 1
+                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS2) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS2 + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS2 - Pi)) < 0.01 Then
                     Hairetsu.EachLine(i).Cood = 2
                     WallLG2(k) = Hairetsu.EachLine(i).DsdFrmBS
                     k = k + 1
-                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS3) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS3 + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS3 - Degree)) < 0.01 Then
+                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS3) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS3 + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS3 - Pi)) < 0.01 Then
                     Hairetsu.EachLine(i).Cood = 3
                     WallLG3(m) = Hairetsu.EachLine(i).DsdFrmBS
                     m = m + 1
@@ -281,19 +280,19 @@ Skip1:
             Next
         ElseIf Hairetsu.MyCal.RadToDeg(DsdBS2) >= 60 And Hairetsu.MyCal.RadToDeg(DsdBS2) <= 120 Or Hairetsu.MyCal.RadToDeg(DsdBS2) >= 240 And Hairetsu.MyCal.RadToDeg(DsdBS2) <= 300 Or Hairetsu.MyCal.RadToDeg(DsdBS2) >= -120 And Hairetsu.MyCal.RadToDeg(DsdBS2) <= -60 Or Hairetsu.MyCal.RadToDeg(DsdBS2) >= -300 And Hairetsu.MyCal.RadToDeg(DsdBS2) <= -240 Then
             For i = 0 To lIndex
-                If Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS0) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS0 + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS0 - Degree)) < 0.01 Then
+                If Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS0) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS0 + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS0 - Pi)) < 0.01 Then
                     Hairetsu.EachLine(i).Cood = 1
-                    WallLG1(SunpoPoint) = Hairetsu.EachLine(i).DsdFrmBS
-                    SunpoPoint = SunpoPoint + 1
-                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS1) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS1 + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS1 - Degree)) < 0.01 Then
+                    WallLG1(YNum) = Hairetsu.EachLine(i).DsdFrmBS
+                    YNum = YNum + 1
+                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS1) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS1 + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS1 - Pi)) < 0.01 Then
                     Hairetsu.EachLine(i).Cood = 2
                     WallLG2(k) = Hairetsu.EachLine(i).DsdFrmBS
                     k = k + 1
-                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS2) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS2 + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS2 - Degree)) < 0.01 Then
+                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS2) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS2 + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS2 - Pi)) < 0.01 Then
                     Hairetsu.EachLine(i).Cood = 0
-                    WallLG0(ScrPnt) = Hairetsu.EachLine(i).DsdFrmBS
-                    ScrPnt = ScrPnt + 1
-                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS3) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS3 + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS3 - Degree)) < 0.01 Then
+                    WallLG0(XNum) = Hairetsu.EachLine(i).DsdFrmBS
+                    XNum = XNum + 1
+                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS3) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS3 + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS3 - Pi)) < 0.01 Then
                     Hairetsu.EachLine(i).Cood = 3
                     WallLG3(m) = Hairetsu.EachLine(i).DsdFrmBS
                     m = m + 1
@@ -303,19 +302,19 @@ Skip1:
             Next
         Else
             For i = 0 To lIndex
-                If Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS0) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS0 + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS0 - Degree)) < 0.01 Then
+                If Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS0) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS0 + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS0 - Pi)) < 0.01 Then
                     Hairetsu.EachLine(i).Cood = 0
-                    WallLG0(ScrPnt) = Hairetsu.EachLine(i).DsdFrmBS
-                    ScrPnt = ScrPnt + 1
-                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS1) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS1 + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS1 - Degree)) < 0.01 Then
+                    WallLG0(XNum) = Hairetsu.EachLine(i).DsdFrmBS
+                    XNum = XNum + 1
+                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS1) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS1 + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS1 - Pi)) < 0.01 Then
                     Hairetsu.EachLine(i).Cood = 1
-                    WallLG1(SunpoPoint) = Hairetsu.EachLine(i).DsdFrmBS
-                    SunpoPoint = SunpoPoint + 1
-                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS2) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS2 + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS2 - Degree)) < 0.01 Then
+                    WallLG1(YNum) = Hairetsu.EachLine(i).DsdFrmBS
+                    YNum = YNum + 1
+                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS2) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS2 + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS2 - Pi)) < 0.01 Then
                     Hairetsu.EachLine(i).Cood = 2
                     WallLG2(k) = Hairetsu.EachLine(i).DsdFrmBS
                     k = k + 1
-                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS3) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS3 + Degree)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS3 - Degree)) < 0.01 Then
+                ElseIf Math.Abs(Hairetsu.EachLine(i).LineAng - DsdBS3) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS3 + Pi)) < 0.01 Or Math.Abs(Hairetsu.EachLine(i).LineAng - (DsdBS3 - Pi)) < 0.01 Then
                     Hairetsu.EachLine(i).Cood = 3
                     WallLG3(m) = Hairetsu.EachLine(i).DsdFrmBS
                     m = m + 1
@@ -327,25 +326,25 @@ Skip1:
 
         ' A group with no lines becomes an empty array, since ReDim Preserve to -1 gives zero
         ' elements, and RowCangeLine handles it.
-        ReDim Preserve WallLG0(ScrPnt - 1)
-        ReDim Preserve WallLG1(SunpoPoint - 1)
+        ReDim Preserve WallLG0(XNum - 1)
+        ReDim Preserve WallLG1(YNum - 1)
         ReDim Preserve WallLG2(k - 1)
         ReDim Preserve WallLG3(m - 1)
 
         '-------各パターン
-        Hairetsu.XAxisNum = ScrPnt
-        Hairetsu.YAxisNum = SunpoPoint
+        Hairetsu.XAxisNum = XNum
+        Hairetsu.YAxisNum = YNum
         Hairetsu.WAxisNum = k
         Hairetsu.VAxisNum = m
 
-        ReDim Hairetsu.XAxis(ScrPnt - 1)
-        ReDim Hairetsu.YAxis(SunpoPoint - 1)
+        ReDim Hairetsu.XAxis(XNum - 1)
+        ReDim Hairetsu.YAxis(YNum - 1)
         ReDim Hairetsu.WAxis(k - 1)
         ReDim Hairetsu.VAxis(m - 1)
 
         ' This total subtracts groups 0 to 3 from the slot count, so only group 4 lines and unused
         ' slots stay in it.
-        Hairetsu.NAxisNum = Hairetsu.LineSum + 1 - ScrPnt - SunpoPoint - k - m
+        Hairetsu.NAxisNum = Hairetsu.LineSum + 1 - XNum - YNum - k - m
 
         ' Each group's distances are sorted in ascending order. A line's rank in this list becomes
         ' its Number.
@@ -449,7 +448,7 @@ Skip1:
         Dim tStpX, tStpY, tEnpX, tEnpY, Dist1, Dist2 As Double
         Dim jdg As Integer
         Dim RPnts(3), LPnts(3), CPnts(3) As Double
-        Dim cntt As Integer
+        Dim CrossAxis As Integer
 
         lIndex = UBound(Hairetsu.stAxis)
         ' Every axis needs a wall list.
@@ -493,7 +492,7 @@ Skip1:
 
                             '線の重なり
                             If (tU <> i Or k <> j) And Hairetsu.MyCal.JdgLineIntSec(StpX, StpY, EnpX, EnpY, tStpX, tStpY, tEnpX, tEnpY) = True And Dist2 > 600 Then '長さが600以下ならスキップ
-                                ' CPnts now receives the crossing point and cntt the axis it was
+                                ' CPnts now receives the crossing point and CrossAxis the axis it was
                                 ' found in. That crossing point is stored as the opening's
                                 ' position.
                                 jdg = 1
@@ -502,9 +501,9 @@ Skip1:
                                     CPnts(a) = Val
                                     a = a + 1
                                 Next
-                                cntt = tU
+                                CrossAxis = tU
                                 ' Exit For leaves only the k loop. A later axis that also matches
-                                ' overwrites cntt and CPnts, so the last matching axis receives
+                                ' overwrites CrossAxis and CPnts, so the last matching axis receives
                                 ' the opening.
                                 Exit For
                             End If
@@ -516,18 +515,18 @@ Skip1:
                 ' The opening is appended to stKaiko at the index of the crossed axis, and b
                 ' counts moved pieces.
                 If jdg = 1 Then
-                    ' Precondition: stKaiko(cntt).Center must already be allocated, because UBound
+                    ' Precondition: stKaiko(CrossAxis).Center must already be allocated, because UBound
                     ' is read before growing it. Axis grows to the same length.
-                    lIndex2 = UBound(Hairetsu.stKaiko(cntt).Center)
-                    ReDim Preserve Hairetsu.stKaiko(cntt).Center(lIndex2 + 1)
-                    ReDim Preserve Hairetsu.stKaiko(cntt).Axis(lIndex2 + 1)
+                    lIndex2 = UBound(Hairetsu.stKaiko(CrossAxis).Center)
+                    ReDim Preserve Hairetsu.stKaiko(CrossAxis).Center(lIndex2 + 1)
+                    ReDim Preserve Hairetsu.stKaiko(CrossAxis).Axis(lIndex2 + 1)
                     b = b + 1
-                    Hairetsu.stKaiko(cntt).Center(lIndex2 + 1).StPoint.ptX = StpX
-                    Hairetsu.stKaiko(cntt).Center(lIndex2 + 1).StPoint.ptY = StpY
-                    Hairetsu.stKaiko(cntt).Center(lIndex2 + 1).EnPoint.ptX = EnpX
-                    Hairetsu.stKaiko(cntt).Center(lIndex2 + 1).EnPoint.ptY = EnpY
-                    Hairetsu.stKaiko(cntt).Axis(lIndex2 + 1).ptX = CPnts(0)
-                    Hairetsu.stKaiko(cntt).Axis(lIndex2 + 1).ptY = CPnts(1)
+                    Hairetsu.stKaiko(CrossAxis).Center(lIndex2 + 1).StPoint.ptX = StpX
+                    Hairetsu.stKaiko(CrossAxis).Center(lIndex2 + 1).StPoint.ptY = StpY
+                    Hairetsu.stKaiko(CrossAxis).Center(lIndex2 + 1).EnPoint.ptX = EnpX
+                    Hairetsu.stKaiko(CrossAxis).Center(lIndex2 + 1).EnPoint.ptY = EnpY
+                    Hairetsu.stKaiko(CrossAxis).Axis(lIndex2 + 1).ptX = CPnts(0)
+                    Hairetsu.stKaiko(CrossAxis).Axis(lIndex2 + 1).ptY = CPnts(1)
                     ' A zeroed piece is how later steps recognise a moved opening: this method's
                     ' second loop and LineMaxVector both skip all-zero segments.
                     Hairetsu.stAxis(i).ItWall(j).StPoint.ptX = 0
