@@ -13,7 +13,7 @@ Public Class Form13
         For i = 0 To UB
             ' Area is divided by 1,000,000, so 12,345,678 shows as "1 : 12.3㎡".
             Num(i) = ((i + 1).ToString + " : " _
-                & Format(Hairetsu.stSitsu(i).Area / 1000 ^ 2, "#,##0.0").ToString _
+                & Format(Hairetsu.stSitsu(i).Area / 1000 ^ 2, "#,##0.0") _
             + "㎡")
         Next
         ListBox1.Items.Clear()
@@ -70,7 +70,7 @@ Public Class Form13
                 If Hairetsu.stSitsu(i).Area < 0 Then
                     Hairetsu.stSitsu(i).Area = Hairetsu.stSitsu(i).Area * -1
                     Num(i) = ((i + 1).ToString + " : " _
-                                    & Format(Hairetsu.stSitsu(i).Area / 1000 ^ 2, "#,##0.0").ToString _
+                                    & Format(Hairetsu.stSitsu(i).Area / 1000 ^ 2, "#,##0.0") _
                                     + "㎡")
 
                 End If
@@ -108,7 +108,7 @@ Public Class Form13
             End If
             Hairetsu.TotalSq = Hairetsu.TotalSq + SitsuSq
         Next
-        Sq = Format(Hairetsu.TotalSq / 1000 ^ 2, "#,##0.##").ToString
+        Sq = Format(Hairetsu.TotalSq / 1000 ^ 2, "#,##0.##")
         If Sq <> 0 Then MessageBox.Show("室面積の合計は " + Sq + "㎡です。")
 
         Me.Close()

@@ -117,7 +117,7 @@ Public Class TextWork
         Dim intLoop As Integer
         Dim sLength As Integer
         Dim sYTksgi(15) As Integer
-        Dim sLyrName(15) As String
+        Dim sLyrScale(15) As String
 
         '行(sLayerScale)の文字数を数える
         sLength = sLayerScale.Length
@@ -133,15 +133,15 @@ Public Class TextWork
         Next
 
         For intLoop = 0 To 14
-            sLyrName(intLoop) = sLayerScale.Substring(sYTksgi(intLoop) + 1,
+            sLyrScale(intLoop) = sLayerScale.Substring(sYTksgi(intLoop) + 1,
                                                       sYTksgi(intLoop + 1) - sYTksgi(intLoop) - 1)
         Next
         intLoop = 15
         ' The last value runs to the end of the line and keeps its leading space, which Val
         ' ignores.
-        sLyrName(intLoop) = sLayerScale.Substring(sYTksgi(intLoop))
+        sLyrScale(intLoop) = sLayerScale.Substring(sYTksgi(intLoop))
 
-        Return sLyrName
+        Return sLyrScale
 
     End Function
 
@@ -167,8 +167,8 @@ Public Class TextWork
         Dim iYTksgi(5) As Integer
 
         Dim text(4) As String
-        Dim sEchMojiH As String = "0"
-        Dim sEchMojiV As String = "0"
+        Dim sEchLayerG As String = "0"
+        Dim sEchLayerY As String = "0"
         Dim Echcn As Integer
         Dim LyrNum As Integer
         Dim sEchHlength As Integer
@@ -342,23 +342,23 @@ Public Class TextWork
             For i = 0 To Num1 '書き込み前の元図データの行数を取得
                 Str = sArrayJ(i)
                 If Microsoft.VisualBasic.Left(Str, 2) = "lg" Then
-                    sEchMojiH = Microsoft.VisualBasic.Right(Str, 1)
+                    sEchLayerG = Microsoft.VisualBasic.Right(Str, 1)
                 End If
 
-                If sEchMojiH = "a" Or sEchMojiH = "A" Then
+                If sEchLayerG = "a" Or sEchLayerG = "A" Then
                     LyrNum = 10
-                ElseIf sEchMojiH = "b" Or sEchMojiH = "B" Then
+                ElseIf sEchLayerG = "b" Or sEchLayerG = "B" Then
                     LyrNum = 11
-                ElseIf sEchMojiH = "c" Or sEchMojiH = "C" Then
+                ElseIf sEchLayerG = "c" Or sEchLayerG = "C" Then
                     LyrNum = 12
-                ElseIf sEchMojiH = "d" Or sEchMojiH = "D" Then
+                ElseIf sEchLayerG = "d" Or sEchLayerG = "D" Then
                     LyrNum = 13
-                ElseIf sEchMojiH = "e" Or sEchMojiH = "E" Then
+                ElseIf sEchLayerG = "e" Or sEchLayerG = "E" Then
                     LyrNum = 14
-                ElseIf sEchMojiH = "f" Or sEchMojiH = "F" Then
+                ElseIf sEchLayerG = "f" Or sEchLayerG = "F" Then
                     LyrNum = 15
                 Else
-                    LyrNum = Microsoft.VisualBasic.Val(sEchMojiH)
+                    LyrNum = Microsoft.VisualBasic.Val(sEchLayerG)
                 End If
 
                 ' This local shadows the shared iScale set above. Each text stores the scale of
@@ -367,7 +367,7 @@ Public Class TextWork
                 Dim iScale As Double = 1 / iLyrNm(LyrNum)
 
                 If Microsoft.VisualBasic.Left(Str, 2) = "ly" Then
-                    sEchMojiV = Microsoft.VisualBasic.Right(Str, 1)
+                    sEchLayerY = Microsoft.VisualBasic.Right(Str, 1)
                 End If
 
                 If Microsoft.VisualBasic.Left(Str, 2) = "cn" Then
@@ -424,8 +424,8 @@ Public Class TextWork
                     stEnterMojiH(Num2).Moji.angX = Microsoft.VisualBasic.Val(jText(3))
                     stEnterMojiH(Num2).Moji.angY = Microsoft.VisualBasic.Val(jText(4))
                     stEnterMojiH(Num2).Moji.EchMoji = jText(5)
-                    stEnterMojiH(Num2).lg = sEchMojiH
-                    stEnterMojiH(Num2).ly = sEchMojiV
+                    stEnterMojiH(Num2).lg = sEchLayerG
+                    stEnterMojiH(Num2).ly = sEchLayerY
                     stEnterMojiH(Num2).Scale = iScale
                     If Echcn = 0 Then
                         ReDim stEnterMojiH(Num2).cn_f(4)
@@ -466,29 +466,29 @@ Public Class TextWork
             For i = 0 To Num1 '書き込み前の元図データの行数を取得
                 Str = sArrayJ(i)
                 If Microsoft.VisualBasic.Left(Str, 2) = "lg" Then
-                    sEchMojiH = Microsoft.VisualBasic.Right(Str, 1)
+                    sEchLayerG = Microsoft.VisualBasic.Right(Str, 1)
                 End If
 
-                If sEchMojiH = "a" Or sEchMojiH = "A" Then
+                If sEchLayerG = "a" Or sEchLayerG = "A" Then
                     LyrNum = 10
-                ElseIf sEchMojiH = "b" Or sEchMojiH = "B" Then
+                ElseIf sEchLayerG = "b" Or sEchLayerG = "B" Then
                     LyrNum = 11
-                ElseIf sEchMojiH = "c" Or sEchMojiH = "C" Then
+                ElseIf sEchLayerG = "c" Or sEchLayerG = "C" Then
                     LyrNum = 12
-                ElseIf sEchMojiH = "d" Or sEchMojiH = "D" Then
+                ElseIf sEchLayerG = "d" Or sEchLayerG = "D" Then
                     LyrNum = 13
-                ElseIf sEchMojiH = "e" Or sEchMojiH = "E" Then
+                ElseIf sEchLayerG = "e" Or sEchLayerG = "E" Then
                     LyrNum = 14
-                ElseIf sEchMojiH = "f" Or sEchMojiH = "F" Then
+                ElseIf sEchLayerG = "f" Or sEchLayerG = "F" Then
                     LyrNum = 15
                 Else
-                    LyrNum = Microsoft.VisualBasic.Val(sEchMojiH)
+                    LyrNum = Microsoft.VisualBasic.Val(sEchLayerG)
                 End If
 
                 Dim iScale As Double = 1 / iLyrNm(LyrNum)
 
                 If Microsoft.VisualBasic.Left(Str, 2) = "ly" Then
-                    sEchMojiV = Microsoft.VisualBasic.Right(Str, 1)
+                    sEchLayerY = Microsoft.VisualBasic.Right(Str, 1)
                 End If
 
                 ' The cn handling here is the same as for the horizontal texts.
@@ -539,8 +539,8 @@ Public Class TextWork
                     stEnterMojiV(Num2).Moji.angX = Microsoft.VisualBasic.Val(jText(3))
                     stEnterMojiV(Num2).Moji.angY = Microsoft.VisualBasic.Val(jText(4))
                     stEnterMojiV(Num2).Moji.EchMoji = jText(5)
-                    stEnterMojiV(Num2).lg = sEchMojiH
-                    stEnterMojiV(Num2).ly = sEchMojiV
+                    stEnterMojiV(Num2).lg = sEchLayerG
+                    stEnterMojiV(Num2).ly = sEchLayerY
                     stEnterMojiV(Num2).Scale = iScale
                     If Echcn = 0 Then
                         ReDim stEnterMojiV(Num2).cn_f(4)
@@ -587,10 +587,10 @@ Public Class TextWork
         Dim iSitsuName As String
         Dim YsnSitsuArea As String
         Dim SitsuArea As Double
-        Dim XPoint As Double
-        Dim YPoint As Double
-        Dim StsNmLenH As Double
-        Dim StsNmLenV As Double
+        Dim StAng As Double
+        Dim EdAng As Double
+        Dim MojiAngX As Double
+        Dim MojiAngY As Double
         Dim LyrNum As Integer
         Dim k As Integer
 
@@ -646,7 +646,7 @@ Public Class TextWork
         Dim s As String
         Dim Dis As Double
         Dim ExCp As Double
-        Dim s2 As String()
+        Dim RvwLines As String()
 
         Dim pai As Double = Math.Atan(1.0#) * 4
 
@@ -1037,8 +1037,8 @@ Public Class TextWork
             End If
         End If
         ' The review window is filled batch by batch, walls first and then doors and windows, and
-        ' is shown modally. When it closes, Dnstr fills s2, and those lines are appended after the
-        ' windows below.
+        ' is shown modally. When it closes, Dnstr fills RvwLines, and those lines are appended after
+        ' the windows below.
         If AdptFlag = True Then
             If KaikoFlag = True Then
                 If KaikWAdjstFlg = False Then
@@ -1054,13 +1054,13 @@ Public Class TextWork
             Num3 = UBound(EachLine)
             If Num3 > -1 Then
                 If WorkMode = 1 Then
-                    Dim num6 As Integer = UBound(stWalls)
-                    If num6 > -1 Then
-                        ' Left lines take indices 0 to num6 and right lines continue from Num3 +
+                    Dim LastIdx As Integer = UBound(stWalls)
+                    If LastIdx > -1 Then
+                        ' Left lines take indices 0 to LastIdx and right lines continue from Num3 +
                         ' 1. When there are as many walls as EachLine entries, the two runs fill 0
-                        ' to num6*2+1 without a gap, matching the bound given here.
-                        NewForm1.LineBoundary(num6 * 2 + 1)
-                        For i = 0 To num6
+                        ' to LastIdx*2+1 without a gap, matching the bound given here.
+                        NewForm1.LineBoundary(LastIdx * 2 + 1)
+                        For i = 0 To LastIdx
                             x1 = stWalls(i).ItWallL.StPoint.ptX
                             y1 = stWalls(i).ItWallL.StPoint.ptY
                             x2 = stWalls(i).ItWallL.EnPoint.ptX
@@ -1068,52 +1068,52 @@ Public Class TextWork
                             NewForm1.DnLine(x1, y1, x2, y2, iScale, i)
                         Next
 
-                        For i = 0 To num6
+                        For i = 0 To LastIdx
                             x1 = stWalls(i).ItWallR.StPoint.ptX
                             y1 = stWalls(i).ItWallR.StPoint.ptY
                             x2 = stWalls(i).ItWallR.EnPoint.ptX
                             y2 = stWalls(i).ItWallR.EnPoint.ptY
                             NewForm1.DnLine(x1, y1, x2, y2, iScale, i + Num3 + 1)
                         Next
-                        NewForm1.OldNumAdd(num6 * 2 + 2)
+                        NewForm1.OldNumAdd(LastIdx * 2 + 2)
 
                     End If
                 ElseIf WorkMode = 2 Then
                     For idx = 0 To Num3
-                        Dim num6 As Integer = -1
+                        Dim LastIdx As Integer = -1
                         For i = 0 To UBound(stWallSegs(idx).ItWallLClm.k)
-                            ' The first entry whose start is exactly (0,0) ends the list, so num6
+                            ' The first entry whose start is exactly (0,0) ends the list, so LastIdx
                             ' ends as the index of the last entry before it.
                             If stWallSegs(idx).ItWallLClm.k(i).StPoint.ptX = 0 And stWallSegs(idx).ItWallLClm.k(i).StPoint.ptY = 0 Then Exit For
-                            num6 += 1
+                            LastIdx += 1
                         Next
-                        If num6 > -1 Then
-                            '0に対しNothingクラスを考慮した数　num6
-                            NewForm1.LineBoundary(num6)
-                            For i = 0 To num6
+                        If LastIdx > -1 Then
+                            '0に対しNothingクラスを考慮した数　LastIdx
+                            NewForm1.LineBoundary(LastIdx)
+                            For i = 0 To LastIdx
                                 x1 = stWallSegs(idx).ItWallLClm.k(i).StPoint.ptX
                                 y1 = stWallSegs(idx).ItWallLClm.k(i).StPoint.ptY
                                 x2 = stWallSegs(idx).ItWallLClm.k(i).EnPoint.ptX
                                 y2 = stWallSegs(idx).ItWallLClm.k(i).EnPoint.ptY
                                 NewForm1.DnLine(x1, y1, x2, y2, iScale, i)
                             Next
-                            NewForm1.OldNumAdd(num6 + 1)
+                            NewForm1.OldNumAdd(LastIdx + 1)
                         End If
-                        num6 = -1
+                        LastIdx = -1
                         For i = 0 To UBound(stWallSegs(idx).ItWallRClm.k)
                             If stWallSegs(idx).ItWallRClm.k(i).StPoint.ptX = 0 And stWallSegs(idx).ItWallRClm.k(i).StPoint.ptY = 0 Then Exit For
-                            num6 += 1
+                            LastIdx += 1
                         Next
-                        If num6 > -1 Then
-                            NewForm1.LineBoundary(num6)
-                            For i = 0 To num6
+                        If LastIdx > -1 Then
+                            NewForm1.LineBoundary(LastIdx)
+                            For i = 0 To LastIdx
                                 x1 = stWallSegs(idx).ItWallRClm.k(i).StPoint.ptX
                                 y1 = stWallSegs(idx).ItWallRClm.k(i).StPoint.ptY
                                 x2 = stWallSegs(idx).ItWallRClm.k(i).EnPoint.ptX
                                 y2 = stWallSegs(idx).ItWallRClm.k(i).EnPoint.ptY
                                 NewForm1.DnLine(x1, y1, x2, y2, iScale, i)
                             Next
-                            NewForm1.OldNumAdd(num6 + 1)
+                            NewForm1.OldNumAdd(LastIdx + 1)
                         End If
 
                         ' A trim line starting at (0,0) is treated as absent and is not shown.
@@ -1212,7 +1212,7 @@ Public Class TextWork
             ' データリスト作成完了
             NewForm1.ShowDialog()
             ' データを文字列配列にセットする
-            NewForm1.Dnstr(s2)
+            NewForm1.Dnstr(RvwLines)
 
         End If
 
@@ -1308,15 +1308,15 @@ Public Class TextWork
                             If Not (Math.Abs(x1 - x2) < 0.1 And Math.Abs(y1 - y2) < 0.1 Or (x1 = 0 And y1 = 0) Or (x2 = 0 And y2 = 0)) Then
                                 If Math.Abs(x1 - c1x) < 0.1 Then
                                     If y1 > c1y Then
-                                        XPoint = pai * 0.5
+                                        StAng = pai * 0.5
                                     ElseIf y1 < c1y Then
-                                        XPoint = pai * -0.5
+                                        StAng = pai * -0.5
                                     End If
                                 ElseIf Math.Abs(y1 - c1y) < 0.1 Then
                                     If x1 > c1x Then
-                                        XPoint = 0
+                                        StAng = 0
                                     ElseIf x1 < c1x Then
-                                        XPoint = pai
+                                        StAng = pai
                                     End If
                                 Else
                                     ' This is the quadrant-adjusted angle of the point around the
@@ -1324,38 +1324,38 @@ Public Class TextWork
                                     ' vertical or horizontal were set to exact values above.
                                     ' Example: offset (-100, -100) gives |atan 1| = 0.785, then
                                     ' 0.785 - π = -2.356 (-135°).
-                                    XPoint = Math.Abs(Math.Atan((y1 - c1y) / (x1 - c1x)))
+                                    StAng = Math.Abs(Math.Atan((y1 - c1y) / (x1 - c1x)))
 
                                     If (x1 - c1x < 0) And (y1 - c1y >= 0) Then
-                                        XPoint = pai - XPoint
+                                        StAng = pai - StAng
                                     ElseIf (x1 - c1x >= 0) And (y1 - c1y < 0) Then
-                                        XPoint *= -1
+                                        StAng *= -1
                                     ElseIf (x1 - c1x < 0) And (y1 - c1y < 0) Then
-                                        XPoint = XPoint - pai
+                                        StAng = StAng - pai
                                     End If
                                 End If
 
                                 If Math.Abs(x2 - c1x) < 0.1 Then
                                     If y2 > c1y Then
-                                        YPoint = pai * 0.5
+                                        EdAng = pai * 0.5
                                     ElseIf y2 < c1y Then
-                                        YPoint = pai * -0.5
+                                        EdAng = pai * -0.5
                                     End If
                                 ElseIf Math.Abs(y2 - c1y) < 0.1 Then
                                     If x2 > c1x Then
-                                        YPoint = 0
+                                        EdAng = 0
                                     ElseIf x2 < c1x Then
-                                        YPoint = pai
+                                        EdAng = pai
                                     End If
                                 Else
-                                    YPoint = Math.Abs(Math.Atan((y2 - c1y) / (x2 - c1x)))
+                                    EdAng = Math.Abs(Math.Atan((y2 - c1y) / (x2 - c1x)))
 
                                     If (x2 - c1x < 0) And (y2 - c1y >= 0) Then
-                                        YPoint = pai - YPoint
+                                        EdAng = pai - EdAng
                                     ElseIf (x2 - c1x >= 0) And (y2 - c1y < 0) Then
-                                        YPoint *= -1
+                                        EdAng *= -1
                                     ElseIf (x2 - c1x < 0) And (y2 - c1y < 0) Then
-                                        YPoint = YPoint - pai
+                                        EdAng = EdAng - pai
                                     End If
 
                                 End If
@@ -1367,16 +1367,16 @@ Public Class TextWork
                             ' second point's angle. Example: start π/2 with end 0 becomes 0 to
                             ' π/2, and start π with end -π/2 is kept because -90 + 360 = 270 = 180
                             ' + 90.
-                            If Math.Abs(XPoint + pai * 0.5 - YPoint) < 0.1 Then
+                            If Math.Abs(StAng + pai * 0.5 - EdAng) < 0.1 Then
 
-                            ElseIf Math.Abs(XPoint + pai * 0.5 - (YPoint + pai * 2)) < 0.1 Then
+                            ElseIf Math.Abs(StAng + pai * 0.5 - (EdAng + pai * 2)) < 0.1 Then
 
                             Else
-                                XPoint = YPoint
-                                YPoint = XPoint + (pai * 0.5)
+                                StAng = EdAng
+                                EdAng = StAng + (pai * 0.5)
                             End If
-                            SakiRd = MyCal.RadToDeg(XPoint)
-                            ClsPnt = MyCal.RadToDeg(YPoint)
+                            SakiRd = MyCal.RadToDeg(StAng)
+                            ClsPnt = MyCal.RadToDeg(EdAng)
                             Num2 = UBound(sArrayJ)
                             ' The ci fields are centre x, centre y, radius, start angle and end
                             ' angle. The angles go through MyCal.RadToDeg, matching the 0 and 360
@@ -1409,64 +1409,64 @@ Public Class TextWork
                                 If Not (Math.Abs(x1 - x2) < 0.1 And Math.Abs(y1 - y2) < 0.1 Or (x1 = 0 And y1 = 0) Or (x2 = 0 And y2 = 0)) Then
                                     If Math.Abs(x1 - c1x) < 0.1 Then
                                         If y1 > c1y Then
-                                            XPoint = pai * 0.5
+                                            StAng = pai * 0.5
                                         ElseIf y1 < c1y Then
-                                            XPoint = pai * -0.5
+                                            StAng = pai * -0.5
                                         End If
                                     ElseIf Math.Abs(y1 - c1y) < 0.1 Then
                                         If x1 > c1x Then
-                                            XPoint = 0
+                                            StAng = 0
                                         ElseIf x1 < c1x Then
-                                            XPoint = pai
+                                            StAng = pai
                                         End If
                                     Else
-                                        XPoint = Math.Abs(Math.Atan((y1 - c1y) / (x1 - c1x)))
+                                        StAng = Math.Abs(Math.Atan((y1 - c1y) / (x1 - c1x)))
 
                                         If x1 - c1x < 0 And y1 - c1y >= 0 Then
-                                            XPoint = pai - XPoint
+                                            StAng = pai - StAng
                                         ElseIf (x1 - c1x >= 0) And (y1 - c1y < 0) Then
-                                            XPoint *= -1
+                                            StAng *= -1
                                         ElseIf (x1 - c1x < 0) And (y1 - c1y < 0) Then
-                                            XPoint = XPoint - pai
+                                            StAng = StAng - pai
                                         End If
 
                                     End If
 
                                     If Math.Abs(x2 - c1x) < 0.1 Then
                                         If y2 > c1y Then
-                                            YPoint = pai * 0.5
+                                            EdAng = pai * 0.5
                                         ElseIf y2 < c1y Then
-                                            YPoint = pai * -0.5
+                                            EdAng = pai * -0.5
                                         End If
                                     ElseIf Math.Abs(y2 - c1y) < 0.1 Then
                                         If x2 > c1x Then
-                                            YPoint = 0
+                                            EdAng = 0
                                         ElseIf x2 < c1x Then
-                                            YPoint = pai
+                                            EdAng = pai
                                         End If
                                     Else
-                                        YPoint = Math.Abs(Math.Atan((y2 - c1y) / (x2 - c1x)))
+                                        EdAng = Math.Abs(Math.Atan((y2 - c1y) / (x2 - c1x)))
 
                                         If (x2 - c1x < 0) And (y2 - c1y >= 0) Then
-                                            YPoint = pai - YPoint
+                                            EdAng = pai - EdAng
                                         ElseIf x2 - c1x >= 0 And y2 - c1y < 0 Then
-                                            YPoint *= -1
+                                            EdAng *= -1
                                         ElseIf (x2 - c1x < 0) And (y2 - c1y < 0) Then
-                                            YPoint = YPoint - pai
+                                            EdAng = EdAng - pai
                                         End If
                                     End If
                                 End If
 
-                                If Math.Abs(XPoint + pai * 0.5 - YPoint) < 0.1 Then
+                                If Math.Abs(StAng + pai * 0.5 - EdAng) < 0.1 Then
 
-                                ElseIf Math.Abs(XPoint + pai * 0.5 - (YPoint + pai * 2)) < 0.1 Then
+                                ElseIf Math.Abs(StAng + pai * 0.5 - (EdAng + pai * 2)) < 0.1 Then
 
                                 Else
-                                    XPoint = YPoint
-                                    YPoint = XPoint + (pai * 0.5)
+                                    StAng = EdAng
+                                    EdAng = StAng + (pai * 0.5)
                                 End If
-                                SakiRd = MyCal.RadToDeg(XPoint)
-                                ClsPnt = MyCal.RadToDeg(YPoint)
+                                SakiRd = MyCal.RadToDeg(StAng)
+                                ClsPnt = MyCal.RadToDeg(EdAng)
                                 Num2 = UBound(sArrayJ)
                                 sArrayJ(Num2) = "ci " & c1x & " " & c1y & " " & rd & " " & SakiRd & " " & ClsPnt
                                 ReDim Preserve sArrayJ(Num2 + 1)
@@ -1564,14 +1564,14 @@ Public Class TextWork
         End If
 
         If AdptFlag = True Then
-            If Not s2 Is Nothing Then
-                If UBound(s2) > -1 Then
-                    For idx = 0 To UBound(s2)
+            If Not RvwLines Is Nothing Then
+                If UBound(RvwLines) > -1 Then
+                    For idx = 0 To UBound(RvwLines)
                         ' Empty strings returned from the window are skipped; every other line is
                         ' appended as returned.
-                        If s2(idx) <> "" Then
+                        If RvwLines(idx) <> "" Then
                             Num2 = UBound(sArrayJ)
-                            sArrayJ(Num2) = s2(idx)
+                            sArrayJ(Num2) = RvwLines(idx)
                             ReDim Preserve sArrayJ(Num2 + 1)
                         End If
                     Next
@@ -1617,8 +1617,8 @@ Public Class TextWork
         Dim SitsuArea As Double
         Dim XPoint As Double
         Dim YPoint As Double
-        Dim StsNmLenH As Double
-        Dim StsNmLenV As Double
+        Dim MojiAngX As Double
+        Dim MojiAngY As Double
         Dim LyrNum As Integer
         Dim NewSitsu As Integer
         Dim NewSitsuA As Integer
@@ -1716,8 +1716,7 @@ Public Class TextWork
         Dim oldToX As Double
         Dim oldFrY As Double
         Dim oldToY As Double
-        Dim chktmp As Double
-        Dim sngValY As Single = 10000.0F
+        Dim sngValX As Single = 10000.0F
         Dim sgSitsuH As Single = 1.1F
         Dim sgSitsuV As Single = 0.0F
 
@@ -1733,7 +1732,6 @@ Public Class TextWork
             If SquareFlag = True Then
                 Dim Numx As Integer
                 Dim XsnSq As String
-                Dim XsnYukouSq As String
                 Dim XsnSitsuName As String
 
                 Numx = UBound(stSitsu)
@@ -1744,36 +1742,36 @@ Public Class TextWork
                         stSitsuArea = stSitsu(idx).Area / 1000000.0#
                         Select Case iDecimal
                             Case 0
-                                XsnYukouSq = Format(stSitsuArea, "#,##0").ToString
+                                XsnSq = Format(stSitsuArea, "#,##0")
                             Case 1
-                                XsnYukouSq = Format(stSitsuArea, "#,##0.0").ToString
+                                XsnSq = Format(stSitsuArea, "#,##0.0")
                             Case 2
-                                XsnYukouSq = Format(stSitsuArea, "#,##0.00").ToString
+                                XsnSq = Format(stSitsuArea, "#,##0.00")
                             Case 3
-                                XsnYukouSq = Format(stSitsuArea, "#,##0.000").ToString
+                                XsnSq = Format(stSitsuArea, "#,##0.000")
                             Case 4
-                                XsnYukouSq = Format(stSitsuArea, "#,##0.0000").ToString
+                                XsnSq = Format(stSitsuArea, "#,##0.0000")
                             Case 5
-                                XsnYukouSq = Format(stSitsuArea, "#,##0.00000").ToString
+                                XsnSq = Format(stSitsuArea, "#,##0.00000")
                             Case 6
-                                XsnYukouSq = Format(stSitsuArea, "#,##0.000000").ToString
+                                XsnSq = Format(stSitsuArea, "#,##0.000000")
                             Case Else
-                                XsnYukouSq = Format(stSitsuArea, "#,##0.000000").ToString
+                                XsnSq = Format(stSitsuArea, "#,##0.000000")
                         End Select
                         ' A negative area prints as "0" plus the unit, without decimals.
                         If stSitsuArea < 0 Then
                             ' Flag 2 writes the unit as the plain text ｍ^u2 instead of the single
                             ' ㎡ character.
                             If Jww_u2Flg = 2 Then
-                                XsnYukouSq = "0" & "ｍ^u2"
+                                XsnSq = "0" & "ｍ^u2"
                             Else
-                                XsnYukouSq = "0" & "㎡"
+                                XsnSq = "0" & "㎡"
                             End If
                         Else
                             If Jww_u2Flg = 2 Then
-                                XsnYukouSq = XsnYukouSq & "ｍ^u2"
+                                XsnSq = XsnSq & "ｍ^u2"
                             Else
-                                XsnYukouSq = XsnYukouSq & "㎡"
+                                XsnSq = XsnSq & "㎡"
                             End If
                         End If
                         ' With an empty name, or when names are printed, the label is centred on
@@ -1782,7 +1780,7 @@ Public Class TextWork
                             ' Each character counts as half the type width. Example: "12.50㎡" has
                             ' 6 characters, so with width 3 and iScale 0.01 the label starts 6 × 3
                             ' / 2 / 0.01 / 2 = 450 left of the anchor.
-                            SitsuMojiNumW = (Microsoft.VisualBasic.Len(XsnYukouSq) * siTxtTypeW / 2) / iScale / 2
+                            SitsuMojiNumW = (Microsoft.VisualBasic.Len(XsnSq) * siTxtTypeW / 2) / iScale / 2
 
                             ' Example with height 3 and iScale 0.01: 150, plus 165 when sgSitsuV
                             ' is 1.
@@ -1803,7 +1801,7 @@ Public Class TextWork
                             XPoint = stSitsu(idx).StsNmPnt.ptX
                             YPoint = stSitsu(idx).StsNmPnt.ptY - (siTxtTypeH / iScale) * 1.25
                         Else
-                            SitsuMojiNumW = Microsoft.VisualBasic.Len(XsnYukouSq) * siTxtTypeW / 2 / iScale / 2
+                            SitsuMojiNumW = Microsoft.VisualBasic.Len(XsnSq) * siTxtTypeW / 2 / iScale / 2
 
                             SitsuMojiNumH = (siTxtTypeH / iScale / 2) + sgSitsuV * ((siTxtTypeH / iScale) * sgSitsuH) / 2
                             If stSitsu(idx).Iland = 1 Then
@@ -1817,7 +1815,7 @@ Public Class TextWork
                         Num2 = UBound(sArrayJ)
                         ' After ch come the position, the direction (1 0 for horizontal) and the
                         ' text after a double quote, which is the same layout TextIn parses.
-                        sArrayJ(Num2) = "ch " & XPoint - SitsuMojiNumW & " " & YPoint - SitsuMojiNumH & " " & 1 & " " & 0 & " " & Chr(34) & XsnYukouSq
+                        sArrayJ(Num2) = "ch " & XPoint - SitsuMojiNumW & " " & YPoint - SitsuMojiNumH & " " & 1 & " " & 0 & " " & Chr(34) & XsnSq
                         ReDim Preserve sArrayJ(Num2 + 1)
 
                     End If
@@ -1831,30 +1829,30 @@ Public Class TextWork
                         stSitsuArea = TotalSq / 1000000.0#
                         Select Case iDecimal
                             Case 0
-                                XsnYukouSq = Format(stSitsuArea, "#,##0").ToString
+                                XsnSq = Format(stSitsuArea, "#,##0")
                             Case 1
-                                XsnYukouSq = Format(stSitsuArea, "#,##0.0").ToString
+                                XsnSq = Format(stSitsuArea, "#,##0.0")
                             Case 2
-                                XsnYukouSq = Format(stSitsuArea, "#,##0.00").ToString
+                                XsnSq = Format(stSitsuArea, "#,##0.00")
                             Case 3
-                                XsnYukouSq = Format(stSitsuArea, "#,##0.000").ToString
+                                XsnSq = Format(stSitsuArea, "#,##0.000")
                             Case 4
-                                XsnYukouSq = Format(stSitsuArea, "#,##0.0000").ToString
+                                XsnSq = Format(stSitsuArea, "#,##0.0000")
                             Case 5
-                                XsnYukouSq = Format(stSitsuArea, "#,##0.00000").ToString
+                                XsnSq = Format(stSitsuArea, "#,##0.00000")
                             Case 6
-                                XsnYukouSq = Format(stSitsuArea, "#,##0.000000").ToString
+                                XsnSq = Format(stSitsuArea, "#,##0.000000")
                             Case Else
-                                XsnYukouSq = Format(stSitsuArea, "#,##0.000000").ToString
+                                XsnSq = Format(stSitsuArea, "#,##0.000000")
                         End Select
                         'uがマイナスになると0.00002になるので注意
                         If Jww_u2Flg = 2 Then
-                            XsnYukouSq = "床面積：" & XsnYukouSq & "ｍ^u2"
+                            XsnSq = "床面積：" & XsnSq & "ｍ^u2"
                         Else
-                            XsnYukouSq = "床面積：" & XsnYukouSq & "㎡"
+                            XsnSq = "床面積：" & XsnSq & "㎡"
                         End If
 
-                        SitsuMojiNumW = Microsoft.VisualBasic.Len(XsnYukouSq) * siTxtTypeW / 2 / iScale / 2
+                        SitsuMojiNumW = Microsoft.VisualBasic.Len(XsnSq) * siTxtTypeW / 2 / iScale / 2
 
                         SitsuMojiNumH = (siTxtTypeH / iScale / 2)
                         XPoint = stWholeSum.FocusPnt.ptX
@@ -1862,7 +1860,7 @@ Public Class TextWork
                         YPoint = stWholeSum.FocusPnt.ptY + (siTxtTypeH / iScale) * 2.5
 
                         Num2 = UBound(sArrayJ)
-                        sArrayJ(Num2) = "ch " & XPoint - SitsuMojiNumW & " " & YPoint - SitsuMojiNumH & " " & 1 & " " & 0 & " " & Chr(34) & XsnYukouSq
+                        sArrayJ(Num2) = "ch " & XPoint - SitsuMojiNumW & " " & YPoint - SitsuMojiNumH & " " & 1 & " " & 0 & " " & Chr(34) & XsnSq
                         ReDim Preserve sArrayJ(Num2 + 1)
                     End If
                 End If
@@ -1914,8 +1912,7 @@ Public Class TextWork
                 'chkmin=面積・chkmin2=面積
                 For idx = 0 To UBound(stYukou)
                     If Not chNm(idx) = -1 Then
-                        chktmp = stYukou(idx).Area
-                        Dim chkmin As Double = chktmp
+                        Dim chkmin As Double = stYukou(idx).Area
                         Dim chkmin2 As Double = stYukou(chNm(idx)).Area
                         ' Of such a pair, the larger area is set to 0 so only the smaller is kept.
                         ' Example: 20,000,000 next to 18,500,000 within the wall width sets the
@@ -1942,21 +1939,21 @@ Public Class TextWork
                                 ' These formats have no forced leading digit, so 0.5 with iDecimal
                                 ' 2 prints ".50", and a value below 0.5 with iDecimal 0 prints
                                 ' nothing.
-                                XsnYukouSq = Format(stSitsuArea, "#,###").ToString
+                                XsnYukouSq = Format(stSitsuArea, "#,###")
                             Case 1
-                                XsnYukouSq = Format(stSitsuArea, "#,###.0").ToString
+                                XsnYukouSq = Format(stSitsuArea, "#,###.0")
                             Case 2
-                                XsnYukouSq = Format(stSitsuArea, "#,###.00").ToString
+                                XsnYukouSq = Format(stSitsuArea, "#,###.00")
                             Case 3
-                                XsnYukouSq = Format(stSitsuArea, "#,###.000").ToString
+                                XsnYukouSq = Format(stSitsuArea, "#,###.000")
                             Case 4
-                                XsnYukouSq = Format(stSitsuArea, "#,###.0000").ToString
+                                XsnYukouSq = Format(stSitsuArea, "#,###.0000")
                             Case 5
-                                XsnYukouSq = Format(stSitsuArea, "#,###.00000").ToString
+                                XsnYukouSq = Format(stSitsuArea, "#,###.00000")
                             Case 6
-                                XsnYukouSq = Format(stSitsuArea, "#,###.000000").ToString
+                                XsnYukouSq = Format(stSitsuArea, "#,###.000000")
                             Case Else
-                                XsnYukouSq = Format(stSitsuArea, "#,###.000000").ToString
+                                XsnYukouSq = Format(stSitsuArea, "#,###.000000")
                         End Select
                         '有効面積
                         If Jww_u2Flg = 2 Then XsnYukouSq = "(" & XsnYukouSq & "ｍ^u2)" Else XsnYukouSq = "(" & XsnYukouSq & "㎡)"
@@ -2058,10 +2055,10 @@ Public Class TextWork
                     For idx = 0 To Num5
                         MojiScale = stEnterMojiH(idx).Scale
                         'もし左側ならば-→＋
-                        XPoint = stEnterMojiH(idx).Moji.ptX + sngValY / MojiScale
+                        XPoint = stEnterMojiH(idx).Moji.ptX + sngValX / MojiScale
                         YPoint = stEnterMojiH(idx).Moji.ptY
-                        StsNmLenH = stEnterMojiH(idx).Moji.angX
-                        StsNmLenV = stEnterMojiH(idx).Moji.angY
+                        MojiAngX = stEnterMojiH(idx).Moji.angX
+                        MojiAngY = stEnterMojiH(idx).Moji.angY
                         ctxt = stEnterMojiH(idx).Moji.EchMoji
 
                         Num4 = UBound(sArrayJ)
@@ -2082,7 +2079,7 @@ Public Class TextWork
                         End If
 
                         Num4 = UBound(sArrayJ)
-                        sArrayJ(Num4) = "ch " & XPoint & " " & YPoint & " " & StsNmLenH & " " & StsNmLenV & " " & Chr(34) & ctxt
+                        sArrayJ(Num4) = "ch " & XPoint & " " & YPoint & " " & MojiAngX & " " & MojiAngY & " " & Chr(34) & ctxt
                         ReDim Preserve sArrayJ(Num4 + 1)
 
                     Next
@@ -2093,10 +2090,10 @@ Public Class TextWork
                     For idx = 0 To Num5
                         MojiScale = stEnterMojiV(idx).Scale
                         'もし左側ならば-→＋
-                        XPoint = stEnterMojiV(idx).Moji.ptX + sngValY / MojiScale
+                        XPoint = stEnterMojiV(idx).Moji.ptX + sngValX / MojiScale
                         YPoint = stEnterMojiV(idx).Moji.ptY
-                        StsNmLenH = stEnterMojiV(idx).Moji.angX
-                        StsNmLenV = stEnterMojiV(idx).Moji.angY
+                        MojiAngX = stEnterMojiV(idx).Moji.angX
+                        MojiAngY = stEnterMojiV(idx).Moji.angY
                         ctxt = stEnterMojiV(idx).Moji.EchMoji
 
                         Num4 = UBound(sArrayJ)
@@ -2120,7 +2117,7 @@ Public Class TextWork
                         End If
 
                         Num4 = UBound(sArrayJ)
-                        sArrayJ(Num4) = "cv " & XPoint & " " & YPoint & " " & StsNmLenH & " " & StsNmLenV & " " & Chr(34) & ctxt
+                        sArrayJ(Num4) = "cv " & XPoint & " " & YPoint & " " & MojiAngX & " " & MojiAngY & " " & Chr(34) & ctxt
                         ReDim Preserve sArrayJ(Num4 + 1)
 
                     Next
