@@ -46,11 +46,11 @@ Public Class ColumnWork
         Dim WLn As Line()
         Dim LnIntrvl As Integer, KijunDist As Integer, LnSts As Integer, LnCdtn As Integer, IsctLnWid As Integer, LnScnDst As Integer
         Dim LnDst As Double, DsPst As Double
-        Dim LineSts As Integer, LineStsLst As Integer, LnShftDst As Integer, ShftFlg As Integer
+        Dim LineSts As Integer, LineStsLst As Integer, LnShftDrctn As Integer, ShftFlg As Integer
         Dim IsctLngth As Double
         Dim TmpList As List(Of Integer) = New List(Of Integer)
         Dim jVal As Integer
-        Dim itmLnLth As Double, ilLineWitdh As Double, tsca As Double, MxLCnt As Double
+        Dim itmLnLth As Double, ilLineWitdh As Double, Score As Double, BestScore As Double
         Dim TmpLineAuto As Line()
         Dim TmpLine As Line()
         Dim ShftLen As Double
@@ -217,7 +217,7 @@ Public Class ColumnWork
                 '内法スパンの両端が外周線に含まれているか判断し含まれていれば左右のWktMdrkをTqP0,TqP1と平行線の交点から決定して呼ぶ
                 BrkLCnt = 0
                 ' Looks for an outline edge parallel to the first axis line and less than 1 unit
-                ' from it. A match makes the first axis line the base for the scan. LnShftDst
+                ' from it. A match makes the first axis line the base for the scan. LnShftDrctn
                 ' takes the side on which the last axis line lies, so the scan moves toward it.
                 For i = 0 To UBound(stGaisyuLn)
 
@@ -233,7 +233,7 @@ Public Class ColumnWork
                             PxDE = tqx
                             PyDE = tqy
                             BrkLCnt = BrkLCnt + 1
-                            LnShftDst = LineSts
+                            LnShftDrctn = LineSts
                             LnFlg = 1
                             Exit For
                         End If
@@ -253,7 +253,7 @@ Public Class ColumnWork
                             PxDE = RXen
                             PyDE = RYen
                             BrkLCnt = BrkLCnt + 1
-                            LnShftDst = LineStsLst
+                            LnShftDrctn = LineStsLst
                             LnFlg = 2
                             Exit For
                         End If
@@ -275,7 +275,7 @@ Public Class ColumnWork
                         PyST = tpy
                         PxDE = tqx
                         PyDE = tqy
-                        LnShftDst = LineSts
+                        LnShftDrctn = LineSts
                         LnFlg = 1
                     End If
                 End If
@@ -312,7 +312,7 @@ Public Class ColumnWork
                     ' Best score so far. It is set once per call, so the comparison runs across
                     ' every pattern and candidate pitch in this call. A candidate must score above
                     ' 1 to be taken at all.
-                    MxLCnt = 1
+                    BestScore = 1
                     If Num = 1 Then
                         ' With one candidate pitch only pattern 0 runs. Otherwise four patterns
                         ' run. When RtnFlg is nonzero every pattern pass uses the same LnSts.
@@ -426,15 +426,15 @@ Public Class ColumnWork
                                 '外周線より内側では、最も近い外周線に直交する
                                 '点を求め、平行な柱芯線を引きそれより外側に配置スパンを決定する
                                 MyCal.MakeLine(tpx, tpy, tqx, tqy)
-                                ' A LnShftDst of 0 adds no line. WLn(Si - 1) is then still the
+                                ' A LnShftDrctn of 0 adds no line. WLn(Si - 1) is then still the
                                 ' previous scan line, or the base line.
-                                If LnShftDst = 1 Then
+                                If LnShftDrctn = 1 Then
                                     WLn(Si).StPoint.ptX = MyCal.VecParaMoveRightC(LnScnDst).StPoint.ptX
                                     WLn(Si).StPoint.ptY = MyCal.VecParaMoveRightC(LnScnDst).StPoint.ptY
                                     WLn(Si).EnPoint.ptX = MyCal.VecParaMoveRightC(LnScnDst).EnPoint.ptX
                                     WLn(Si).EnPoint.ptY = MyCal.VecParaMoveRightC(LnScnDst).EnPoint.ptY
                                     Si = Si + 1
-                                ElseIf LnShftDst = -1 Then
+                                ElseIf LnShftDrctn = -1 Then
                                     WLn(Si).StPoint.ptX = MyCal.VecParaMoveLeftC(LnScnDst).StPoint.ptX
                                     WLn(Si).StPoint.ptY = MyCal.VecParaMoveLeftC(LnScnDst).StPoint.ptY
                                     WLn(Si).EnPoint.ptX = MyCal.VecParaMoveLeftC(LnScnDst).EnPoint.ptX
@@ -512,10 +512,9 @@ Public Class ColumnWork
                                                         ' positive and the previous event was not another
                                                         ' outline-bound neighbour. The smallest such width
                                                         ' feeds the score.
-                                                        LxDst1 = LnDst
                                                         If LnDst > 0 Then
-                                                            If LxDst1 < ilLineWitdh Then
-                                                                ilLineWitdh = LxDst1
+                                                            If LnDst < ilLineWitdh Then
+                                                                ilLineWitdh = LnDst
                                                             End If
                                                         End If
                                                     End If
@@ -1036,14 +1035,14 @@ Public Class ColumnWork
 
                                 If itmLnLth > (KijunDist + 2001) Then
 
-                                    tsca = 100
+                                    Score = 100
 
                                 Else
 
                                     If ilLineWitdh = 0 Then
-                                        tsca = KijunDist
+                                        Score = KijunDist
                                     Else
-                                        tsca = ilLineWitdh
+                                        Score = ilLineWitdh
                                     End If
 
                                 End If
@@ -1052,14 +1051,14 @@ Public Class ColumnWork
                                 ' = 17000.
                                 If EcnmcSpnFlg = True Then
 
-                                    If tsca > 2000 Then
-                                        tsca = tsca + (ExMaxDst * 10)
+                                    If Score > 2000 Then
+                                        Score = Score + (ExMaxDst * 10)
                                     End If
 
                                 Else
 
-                                    If tsca > 4000 Then
-                                        tsca = tsca + (ExMaxDst * 10)
+                                    If Score > 4000 Then
+                                        Score = Score + (ExMaxDst * 10)
                                     End If
 
                                 End If
@@ -1070,12 +1069,12 @@ Public Class ColumnWork
                                 If KijunDist >= (KjnSpan - LineWitdh) And KijunDist < KjnSpan Then
 
                                     If ClmnAutoModeX = 1 Then
-                                        tsca = tsca + 7500
+                                        Score = Score + 7500
                                     ElseIf ClmnAutoModeX = 2 Then
                                         If SmplFlg = 1 Then
-                                            tsca = tsca + 1000
+                                            Score = Score + 1000
                                         Else
-                                            tsca = tsca + 3000
+                                            Score = Score + 3000
                                         End If
                                     End If
 
@@ -1084,7 +1083,7 @@ Public Class ColumnWork
                                 ' On an equal score, the pitch closer to 7000 (EcnmcSpnFlg) or
                                 ' 9000 wins. Example: 8800 held against 9200 stays, because both
                                 ' are 200 away and the test is strict.
-                                If tsca = MxLCnt Then
+                                If Score = BestScore Then
 
                                     If EcnmcSpnFlg = True Then
 
@@ -1106,11 +1105,11 @@ Public Class ColumnWork
 
                                     End If
 
-                                ElseIf tsca > MxLCnt Then
+                                ElseIf Score > BestScore Then
 
                                     ' Only a strictly higher score replaces the held pitch and
                                     ' pattern.
-                                    MxLCnt = tsca
+                                    BestScore = Score
                                     AdjstDfnFlg = LnSts
                                     DtmnAdjstSpn = KijunDist
 
@@ -1194,7 +1193,7 @@ lastLine:
         Dim Xst As Double, Yst As Double, XEn As Double, Yen As Double, Rxst As Double, RyST As Double, RXEn As Double, RYEn As Double
         Dim Sxst As Double, Syst As Double, SXEn As Double, SYEn As Double, LnDsDv As Integer, LnDsAm As Double
         Dim TmpArray(1), TmpArray2(1) As Double
-        Dim LnDst As Double, Pst As Double, PEn As Double
+        Dim LnDst As Double, NrlPx As Double, NrlPy As Double
         Dim WLn As Line()
         Dim LineSts As Integer
         Dim daisu As Integer
@@ -1286,13 +1285,13 @@ lastLine:
                     BrkLCnt = BrkLCnt + 1
                 Next
 
-                Pst = TmpArray(0)
-                PEn = TmpArray(1)
+                NrlPx = TmpArray(0)
+                NrlPy = TmpArray(1)
 
-                Dim MinJAngle As Double, Ikvector As Double, MinIkAngle As Double
+                Dim StExtDst As Double, PntDst As Double, EnExtDst As Double
 
-                MinJAngle = 0
-                MinIkAngle = 0
+                StExtDst = 0
+                EnExtDst = 0
 
                 ' Both maxima are taken from the same distances, so both ends of the rebuilt base
                 ' line lie the same distance from the midpoint. That distance is the farthest any
@@ -1303,40 +1302,40 @@ lastLine:
                     Syst = TmpLineAuto(i).StPoint.ptY
                     SXEn = TmpLineAuto(i).EnPoint.ptX
                     SYEn = TmpLineAuto(i).EnPoint.ptY
-                    Ikvector = MyCal.LineSegDst(Sxst, Syst, Mxst, Myst, Pst, PEn)
+                    PntDst = MyCal.LineSegDst(Sxst, Syst, Mxst, Myst, NrlPx, NrlPy)
 
-                    If Ikvector > MinJAngle Then
-                        MinJAngle = Ikvector
+                    If PntDst > StExtDst Then
+                        StExtDst = PntDst
                     End If
 
-                    Ikvector = MyCal.LineSegDst(SXEn, SYEn, Mxst, Myst, Pst, PEn)
+                    PntDst = MyCal.LineSegDst(SXEn, SYEn, Mxst, Myst, NrlPx, NrlPy)
 
-                    If Ikvector > MinJAngle Then
-                        MinJAngle = Ikvector
+                    If PntDst > StExtDst Then
+                        StExtDst = PntDst
                     End If
 
-                    Ikvector = MyCal.LineSegDst(Sxst, Syst, Mxst, Myst, Pst, PEn)
+                    PntDst = MyCal.LineSegDst(Sxst, Syst, Mxst, Myst, NrlPx, NrlPy)
 
-                    If Ikvector > MinIkAngle Then
-                        MinIkAngle = Ikvector
+                    If PntDst > EnExtDst Then
+                        EnExtDst = PntDst
                     End If
 
-                    Ikvector = MyCal.LineSegDst(SXEn, SYEn, Mxst, Myst, Pst, PEn)
+                    PntDst = MyCal.LineSegDst(SXEn, SYEn, Mxst, Myst, NrlPx, NrlPy)
 
-                    If Ikvector > MinIkAngle Then
-                        MinIkAngle = Ikvector
+                    If PntDst > EnExtDst Then
+                        EnExtDst = PntDst
                     End If
                 Next
 
                 BrkLCnt = 0
-                For Each itm As Double In MyCal.LineSegExtend(XEn, Yen, Mxst, Myst, MinJAngle)
+                For Each itm As Double In MyCal.LineSegExtend(XEn, Yen, Mxst, Myst, StExtDst)
 
                     TmpArray(BrkLCnt) = itm
                     BrkLCnt = BrkLCnt + 1
 
                 Next
                 BrkLCnt = 0
-                For Each itm As Double In MyCal.LineSegExtend(Xst, Yst, Mxst, Myst, MinIkAngle)
+                For Each itm As Double In MyCal.LineSegExtend(Xst, Yst, Mxst, Myst, EnExtDst)
 
                     TmpArray2(BrkLCnt) = itm
                     BrkLCnt = BrkLCnt + 1
@@ -1902,10 +1901,10 @@ StoreAxis:
     Public Sub ClmnMake()
         '柱作成関数
         Dim Xst As Double, Yst As Double, XEn As Double, Yen As Double, kLxst As Double, kLyst As Double, kLxen As Double, kLyen As Double
-        Dim WLst As Double, WJYst As Double, WLen As Double, WJyen As Double
+        Dim WLxst As Double, WLyst As Double, WLxen As Double, WLyen As Double
         Dim VLxst As Double, VLyst As Double, VLxen As Double, VLyen As Double
         Dim ik As Integer, i As Integer, j As Integer, k As Integer, h As Integer
-        Dim dst As Double, Strp As Double
+        Dim MnAxisSiz As Double, AxisSiz As Double
         Dim LineSxPt(17) As Double
         Dim LineCdePts(7) As Double
         Dim ic As Integer, jc As Integer
@@ -2114,15 +2113,15 @@ StoreAxis:
             kLxen = YClmnAxis(0).EnPoint.ptX
             kLyen = YClmnAxis(0).EnPoint.ptY
             If Not WClmnAxis Is Nothing Then
-                WLst = WClmnAxis(0).StPoint.ptX
-                WJYst = WClmnAxis(0).StPoint.ptY
-                WLen = WClmnAxis(0).EnPoint.ptX
-                WJyen = WClmnAxis(0).EnPoint.ptY
+                WLxst = WClmnAxis(0).StPoint.ptX
+                WLyst = WClmnAxis(0).StPoint.ptY
+                WLxen = WClmnAxis(0).EnPoint.ptX
+                WLyen = WClmnAxis(0).EnPoint.ptY
             Else
-                WLst = 0
-                WJYst = 0
-                WLen = 0
-                WJyen = 0
+                WLxst = 0
+                WLyst = 0
+                WLxen = 0
+                WLyen = 0
 
             End If
             If Not VClmnAxis Is Nothing Then
@@ -2139,7 +2138,7 @@ StoreAxis:
             End If
             '軸線同士の交点
             ClmAxsAngle(0) = Math.Abs(MyCal.SegAngle(Xst, Yst, XEn, Yen, kLxst, kLyst, kLxen, kLyen))
-            ClmAxsAngle(1) = Math.Abs(MyCal.SegAngle(Xst, Yst, XEn, Yen, WLst, WJYst, WLen, WJyen))
+            ClmAxsAngle(1) = Math.Abs(MyCal.SegAngle(Xst, Yst, XEn, Yen, WLxst, WLyst, WLxen, WLyen))
             ClmAxsAngle(2) = Math.Abs(MyCal.SegAngle(Xst, Yst, XEn, Yen, VLxst, VLyst, VLxen, VLyen))
 
             JWaxis = XClmnAxis
@@ -2153,31 +2152,31 @@ StoreAxis:
                 MnSiz = ClmSizY
                 If Not WClmnAxis Is Nothing Then
                     axis = WClmnAxis
-                    Strp = ClmSizW
+                    AxisSiz = ClmSizW
                 End If
                 If Not VClmnAxis Is Nothing Then
                     MnAxis = VClmnAxis
-                    dst = ClmSizV
+                    MnAxisSiz = ClmSizV
 
                 End If
             ElseIf Math.Abs(ClmAxsAngle(1) - Rad / 2) < 0.01 Or Math.Abs(ClmAxsAngle(1) - Rad / 2 * 3) < 0.01 Or Math.Abs(ClmAxsAngle(1) - Rad / 2 * 5) < 0.01 Then
                 CntAxis = WClmnAxis
                 MnSiz = ClmSizW
                 axis = YClmnAxis
-                Strp = ClmSizY
+                AxisSiz = ClmSizY
                 If Not VClmnAxis Is Nothing Then
                     MnAxis = VClmnAxis
-                    dst = ClmSizV
+                    MnAxisSiz = ClmSizV
 
                 End If
             ElseIf Math.Abs(ClmAxsAngle(2) - Rad / 2) < 0.01 Or Math.Abs(ClmAxsAngle(2) - Rad / 2 * 3) < 0.01 Or Math.Abs(ClmAxsAngle(2) - Rad / 2 * 5) < 0.01 Then
                 CntAxis = VClmnAxis
                 MnSiz = ClmSizV
                 axis = YClmnAxis
-                Strp = ClmSizY
+                AxisSiz = ClmSizY
                 If Not WClmnAxis Is Nothing Then
                     MnAxis = WClmnAxis
-                    dst = ClmSizW
+                    MnAxisSiz = ClmSizW
 
                 End If
             Else
@@ -2189,9 +2188,9 @@ StoreAxis:
                     MnAxis = VClmnAxis
                 End If
                 MnSiz = ClmSizY
-                Strp = ClmSizW
+                AxisSiz = ClmSizW
 
-                dst = ClmSizV
+                MnAxisSiz = ClmSizV
 
             End If
 
@@ -2404,23 +2403,23 @@ StoreAxis:
                                 Next
 
                                 ic = 2
-                                For Each itm In MyCal.LineSegExtend(XEn, Yen, LineSxPt(0), LineSxPt(1), dst / 2)
+                                For Each itm In MyCal.LineSegExtend(XEn, Yen, LineSxPt(0), LineSxPt(1), MnAxisSiz / 2)
                                     LineSxPt(ic) = itm
                                     ic = ic + 1
                                 Next
 
                                 ic = 4
-                                For Each itm In MyCal.LineSegExtend(Xst, Yst, LineSxPt(0), LineSxPt(1), dst / 2)
+                                For Each itm In MyCal.LineSegExtend(Xst, Yst, LineSxPt(0), LineSxPt(1), MnAxisSiz / 2)
                                     LineSxPt(ic) = itm
                                     ic = ic + 1
                                 Next
                                 ic = 6
-                                For Each itm In MyCal.LineSegExtend(kLxen, kLyen, LineSxPt(0), LineSxPt(1), Strp / 2)
+                                For Each itm In MyCal.LineSegExtend(kLxen, kLyen, LineSxPt(0), LineSxPt(1), AxisSiz / 2)
                                     LineSxPt(ic) = itm
                                     ic = ic + 1
                                 Next
                                 ic = 8
-                                For Each itm In MyCal.LineSegExtend(kLxst, kLyst, LineSxPt(0), LineSxPt(1), Strp / 2)
+                                For Each itm In MyCal.LineSegExtend(kLxst, kLyst, LineSxPt(0), LineSxPt(1), AxisSiz / 2)
                                     LineSxPt(ic) = itm
                                     ic = ic + 1
                                 Next
@@ -2438,7 +2437,7 @@ StoreAxis:
 
                                 ChkCnt = 0
                                 ic = 10
-                                For Each itm In MyCal.VecParaMoveLeft(LineSxPt(2), LineSxPt(3), LineSxPt(4), LineSxPt(5), Strp / 2)
+                                For Each itm In MyCal.VecParaMoveLeft(LineSxPt(2), LineSxPt(3), LineSxPt(4), LineSxPt(5), AxisSiz / 2)
 
                                     LineSxPt(ic) = itm
                                     ic = ic + 1
@@ -2450,7 +2449,7 @@ StoreAxis:
                                 End If
 
                                 ic = 14
-                                For Each itm In MyCal.VecParaMoveRight(LineSxPt(2), LineSxPt(3), LineSxPt(4), LineSxPt(5), Strp / 2)
+                                For Each itm In MyCal.VecParaMoveRight(LineSxPt(2), LineSxPt(3), LineSxPt(4), LineSxPt(5), AxisSiz / 2)
                                     LineSxPt(ic) = itm
                                     ic = ic + 1
                                 Next
