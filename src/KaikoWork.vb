@@ -297,9 +297,8 @@ Public Class KaikoWork
                                         '開口幅の調整
                                         r = UBound(stWallSegs)
                                         For k = 0 To r
-                                            Dim Op As Integer = UBound(stWallSegs(k).ItWallLClm.k)
                                             IntSecFlgL = 0
-                                            For l = 0 To Op
+                                            For l = 0 To UBound(stWallSegs(k).ItWallLClm.k)
                                                 KisX21 = stWallSegs(k).ItWallLClm.k(l).StPoint.ptX
                                                 KisY21 = stWallSegs(k).ItWallLClm.k(l).StPoint.ptY
                                                 KisX31 = stWallSegs(k).ItWallLClm.k(l).EnPoint.ptX
@@ -384,9 +383,8 @@ Public Class KaikoWork
                                         Next
 
                                         For k = 0 To r
-                                            Dim Op As Integer = UBound(stWallSegs(k).ItWallRClm.k)
                                             IntSecFlgR = 0
-                                            For l = 0 To Op
+                                            For l = 0 To UBound(stWallSegs(k).ItWallRClm.k)
                                                 CntX2 = stWallSegs(k).ItWallRClm.k(l).StPoint.ptX
                                                 CntY2 = stWallSegs(k).ItWallRClm.k(l).StPoint.ptY
                                                 CntX3 = stWallSegs(k).ItWallRClm.k(l).EnPoint.ptX

@@ -32,7 +32,7 @@ Public Class SunpoWork
         If Not Hairetsu.XAxis Is Nothing Then EdgeStX = Hairetsu.XAxis(0).StPoint.ptX - 1000000
         If Not Hairetsu.YAxis Is Nothing Then EdgeStY = Hairetsu.YAxis(0).StPoint.ptY - 1000000
         ' …左上スタート
-        SunpoKr = CSng(0.5 / Hairetsu.iScale)
+        SunpoKr = 0.5 / Hairetsu.iScale
         ' Ｘ軸寸法の順番を決める
         If Not Hairetsu.XAxis Is Nothing Then
             UBnd = UBound(Hairetsu.XAxis)
