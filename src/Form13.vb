@@ -3,21 +3,21 @@ Imports System.Drawing.Drawing2D
 Public Class Form13
     Public NewPictureBoxDraw As PictureBoxDraw = New PictureBoxDraw
     Public Property Cancelflg As Integer
-    Dim Num() As String
+    Dim RowTexts() As String
     Private Sub Form13_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim i As Integer
         Dim UB As Integer = UBound(Hairetsu.stSitsu)
 
-        ReDim Num(UB)
+        ReDim RowTexts(UB)
         'リストに登録する
         For i = 0 To UB
             ' Area is divided by 1,000,000, so 12,345,678 shows as "1 : 12.3㎡".
-            Num(i) = ((i + 1).ToString + " : " _
+            RowTexts(i) = ((i + 1).ToString + " : " _
                 & Format(Hairetsu.stSitsu(i).Area / 1000 ^ 2, "#,##0.0") _
             + "㎡")
         Next
         ListBox1.Items.Clear()
-        For Each Ary In Num
+        For Each Ary In RowTexts
             ListBox1.Items.Add(Ary)
         Next Ary
         'リスト描画
@@ -36,18 +36,18 @@ Public Class Form13
         If ListBox1.SelectedItem <> Nothing Then
             For j = 0 To ListBox1.SelectedItems.Count - 1
                 ' SelectedIndices index stSitsu directly, which holds only because the list is
-                ' filled from Num in array order.
+                ' filled from RowTexts in array order.
                 i = ListBox1.SelectedIndices(j)
                 ' A negative Area marks the room as excluded. Flipping the sign keeps the value so
                 ' Button4 can restore it, but an area of zero stays zero and cannot be marked.
                 If Hairetsu.stSitsu(i).Area >= 0 Then
                     Hairetsu.stSitsu(i).Area = Hairetsu.stSitsu(i).Area * -1
-                    Num(i) = ((i + 1).ToString + " : " + "0㎡")
+                    RowTexts(i) = ((i + 1).ToString + " : " + "0㎡")
                 End If
             Next
             ' Rebuilding the items clears the current selection.
             ListBox1.Items.Clear()
-            For Each Ary In Num
+            For Each Ary In RowTexts
                 ListBox1.Items.Add(Ary)
             Next Ary
         ElseIf ListBox1.SelectedItem = Nothing Then
@@ -69,7 +69,7 @@ Public Class Form13
                 i = ListBox1.SelectedIndices(j)
                 If Hairetsu.stSitsu(i).Area < 0 Then
                     Hairetsu.stSitsu(i).Area = Hairetsu.stSitsu(i).Area * -1
-                    Num(i) = ((i + 1).ToString + " : " _
+                    RowTexts(i) = ((i + 1).ToString + " : " _
                                     & Format(Hairetsu.stSitsu(i).Area / 1000 ^ 2, "#,##0.0") _
                                     + "㎡")
 
@@ -77,7 +77,7 @@ Public Class Form13
             Next
 
             ListBox1.Items.Clear()
-            For Each Ary In Num
+            For Each Ary In RowTexts
                 ListBox1.Items.Add(Ary)
             Next Ary
         ElseIf ListBox1.SelectedItem = Nothing Then

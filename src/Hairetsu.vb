@@ -3,7 +3,7 @@ Option Explicit On
 
 Public Module Hairetsu
 
-    ' ---------- structures: Structures (value types) with public FIELDS ----------
+    ' ---------- structures ----------
     Public Structure Point
         Public ptX As Double
         Public ptY As Double
